@@ -1,0 +1,3 @@
+Module modOutGoing
+    Public Packets As New clsSendPacket
+End Module

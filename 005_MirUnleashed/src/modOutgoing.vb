@@ -1,0 +1,4 @@
+Module modOutgoing
+
+    Public Packets As New clsSendPacket
+End Module
