@@ -495,7 +495,7 @@ Public Class Form1
         Dim MoreFiles() As String = DoPlacements(dlgImportRange.SelectedPath)
         Dim NameHolder As String = "0000"
         StartNum = 0
-        LastNum = 9
+        LastNum = 8
         overwrite = False
         For i As Integer = StartNum To LastNum
             If dlgImportRange.SelectedPath <> "" Then
@@ -525,8 +525,8 @@ Public Class Form1
             End If
         Next
         NameHolder = "000"
-        StartNum = 10
-        LastNum = 99
+        StartNum = 9
+        LastNum = 98
         For i As Integer = StartNum To LastNum
             If dlgImportRange.SelectedPath <> "" Then
                 If System.IO.File.Exists(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png") = False Then
@@ -549,8 +549,8 @@ Public Class Form1
             End If
         Next
         NameHolder = "00"
-        StartNum = 100
-        LastNum = 999
+        StartNum = 99
+        LastNum = 998
         For i As Integer = StartNum To LastNum
             If dlgImportRange.SelectedPath <> "" Then
                 If System.IO.File.Exists(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png") = False Then
@@ -573,8 +573,8 @@ Public Class Form1
             End If
         Next
         NameHolder = "0"
-        StartNum = 1000
-        LastNum = 9999
+        StartNum = 999
+        LastNum = 9998
         For i As Integer = StartNum To LastNum
             If dlgImportRange.SelectedPath <> "" Then
                 If System.IO.File.Exists(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png") = False Then
@@ -597,9 +597,9 @@ Public Class Form1
             End If
         Next
         NameHolder = ""
-        StartNum = 10000
-        LastNum = 99999
-        ' No padding is added from here on. For i = 10000 the name is 10001.png.
+        StartNum = 9999
+        LastNum = 99998
+        ' No padding is added from here on. For i = 9999 the name is 10000.png.
         For i As Integer = StartNum To LastNum
             If dlgImportRange.SelectedPath <> "" Then
                 If System.IO.File.Exists(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png") = False Then

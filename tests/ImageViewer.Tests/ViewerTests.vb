@@ -1,0 +1,84 @@
+Imports System.IO
+Imports System.Reflection
+Imports Image_Viewer
+Imports Xunit
+
+' The viewer's jobs that run without a modal dialog, driven through Form1's own handlers.
+Public Class ViewerTests
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "viewer" & Guid.NewGuid().ToString("N"))
+
+    Private Shared Sub Click(ByVal Target As Object, ByVal Handler As String)
+        Target.GetType().GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, New Object() {Target, EventArgs.Empty})
+    End Sub
+
+    Private Function MakePicture(ByVal Name As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Shade As Color) As String
+        Dim Pic As New Bitmap(Width, Height)
+        Pic.SetPixel(0, 0, Shade)
+        Dim FileName As String = Path.Combine(Folder, Name)
+        Pic.Save(FileName, Imaging.ImageFormat.Png)
+        Return FileName
+    End Function
+
+    ' A new library with two pictures in slots 0 and 1, as Import and Next's "Insert new image" leave it.
+    Private Function LibraryWithTwoPictures() As Form1
+        Directory.CreateDirectory(Folder)
+        CurrentFile = Path.Combine(Folder, "tiles.gil")
+        IO.File.WriteAllBytes(CurrentFile, New Byte() {})
+        ImageCount = 1
+        CurrentIndex = 0
+        Images = New clsImages
+        ReDim Images.ImageFile(1), Images.Image(1), Images.FileLength(1), Images.FileOffset(1), Images.OffsetX(1), Images.OffsetY(1)
+        Dim Viewer As New Form1
+        Viewer.AddImage(MakePicture("a.png", 20, 30, Color.Red), 0, 3, 4)
+        Viewer.AddImage(MakePicture("b.png", 7, 9, Color.Blue), 1, -5, 6)
+        Return Viewer
+    End Function
+
+    <Fact>
+    Public Sub SavedLibraryOpensWithTheSamePicturesAndOffsets()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Click(Viewer, "mnuSave_Click")
+
+        Dim Index As String = IO.File.ReadAllText(Path.Combine(Folder, "tiles.gix"))
+        Assert.StartsWith("1" & vbCrLf & "0|0|", Index)
+        modVariables.File = IO.File.ReadAllBytes(CurrentFile)
+        ReDim Preserve modVariables.File(modVariables.File.Length)
+        File2 = IO.File.ReadAllBytes(Path.Combine(Folder, "tiles.gix"))
+        Images = New clsImages
+        LoadImages()
+
+        Assert.Equal(1, ImageCount)
+        Assert.Equal(New Integer() {3, -5}, Images.OffsetX)
+        Assert.Equal(New Integer() {4, 6}, Images.OffsetY)
+        Dim Second As New Bitmap(New MemoryStream(Images.ImageFile(1).File))
+        Assert.Equal(New Size(7, 9), Second.Size)
+        Assert.Equal(Color.Blue.ToArgb(), Second.GetPixel(0, 0).ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub NextAndPreviousStepThroughTheSlots()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Click(Viewer, "btnNext_Click")
+        Assert.Equal(1, CurrentIndex)
+        Assert.Same(Images.Image(1), Viewer.picMain.Image)
+        Assert.Equal("Offset X: -5", Viewer.lblOffsetX.Text)
+        Click(Viewer, "btnPrevious_Click")
+        Assert.Equal(0, CurrentIndex)
+        Assert.Equal("20 x 30", Viewer.lblDimen.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ExitClosesTheWindow()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Viewer.Show()
+        Click(Viewer, "mnuExit_Click")
+        Assert.True(Viewer.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsItsPlaceholderPicture()
+        Dim Box As New About
+        Assert.NotNull(Box.pic1.Image)
+        Assert.NotNull(Box.Icon)
+    End Sub
+End Class
