@@ -14,7 +14,9 @@ Module modExtraFunctions
     Public LogFile As String = Date.Now.Day & "-" & Date.Now.Month & "-" & Date.Now.Year
 
     Public Sub AddLog(ByVal Title As String, ByVal Message As String)
-        ' Touches a form control, so this must run on the thread that owns FrmMain.
+        ' Touches a form control, so this must run on the thread that owns FrmMain: a socket
+        ' thread hands the line over to it.
+        If FrmMain.InvokeRequired Then FrmMain.BeginInvoke(New Action(Of String, String)(AddressOf AddLog), Title, Message) : Exit Sub
         FrmMain.lstLog.Items.Add("[" & Title & "] " & Message)
         FrmMain.lstLog.SetSelected(FrmMain.lstLog.Items.Count - 1, True) 'Autoscroll
     End Sub
@@ -66,7 +68,21 @@ Module modExtraFunctions
         Return RandomGen.Next(Min, Max)
     End Function
 
-    Public Sub Log(ByVal [Title] As String, ByVal Message As String, Optional ByVal NewStart As Integer = 0)
+    ''' <summary>
+    ''' What a log line is, passed as Log's NewStart: Normal opens a run (the server's start line).
+    ''' </summary>
+    Public Enum LogType
+        Normal = 1
+    End Enum
+
+    ''' <summary>
+    ''' A plain line, passed as Log's NewStart.
+    ''' </summary>
+    Public Enum LogColor
+        Debug = 0
+    End Enum
+
+    Public Sub Log(ByVal [Title] As String, Optional ByVal Message As String = "", Optional ByVal NewStart As Integer = 0)
         ' LogStream must be open whenever logging is enabled.
         If Config.EnableLogging Then
             Dim Str As String
