@@ -163,11 +163,12 @@ Module modSocket
                 End Try
             End If
 
-            'continue
+            'continue once this data is handled, so the next read neither overwrites the buffer
+            'nor overtakes this packet
             Try
+                RaiseEvent onDataArrival(tData, tState)
                 tState.WSocket.BeginReceive(tState.Buffer, 0, tState.BufferSize, _
                                     SocketFlags.None, AddressOf Recieve, tState)
-                RaiseEvent onDataArrival(tData, tState)
             Catch ex As Exception
                 RaiseEvent onError("RecieveData", ex, tState)
             End Try
