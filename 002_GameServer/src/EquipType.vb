@@ -18,4 +18,11 @@ Public Enum EquipType
     Weapon = 12
     Helmet = 13
     Bag = 14
+    ' The same slots under the names the wear checks and looks use: the armour slot is
+    ' Clothing, whose OnLooks is the body look.
+    FemaleArmour = Clothing
+    Shield = Clothing
+    LeftBracelet = LeftBrace
+    RearBracelet = RightBracelet
+    RearRing = RightRing
 End Enum

@@ -23,4 +23,7 @@ Public Enum ItemType
     Belt
     Shoes
     Stone
+    SetItem
+    USEABLE
+    USEABLE2
 End Enum

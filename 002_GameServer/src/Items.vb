@@ -56,3 +56,22 @@ End Enum
 Public Enum Belts
     Normal = 1
 End Enum
+
+''' <summary>
+''' An item's Type2 within its ItemType: the armours as in Armours, the USEABLE kinds, then the
+''' USEABLE2 kinds.
+''' </summary>
+Public Enum SubItemType
+    MaleArmour = Armours.Male
+    FemaleArmour = Armours.Female
+    Potion = 1
+    Book = 2
+    Gem = 3
+    Food = 4
+    RevivalPills = 5
+    Scrolls = 6
+    ReturnScroll = 1
+    HealthPotion = 2
+    TeleportScroll = 3
+    MagicTeleportScroll = 4
+End Enum

@@ -9,4 +9,9 @@ Public Enum NeedTypes
     [MC]
     [SC]
     [Class_]
+    ' The same needs under the names the wear check uses.
+    [DamageCore] = [DC]
+    [MagicCore] = [MC]
+    [TaoistCore] = [SC]
+    [Job] = [Class_]
 End Enum

@@ -92,6 +92,13 @@ Public Class clsPlayer
         RedBrownAttack = 3
         AttackAll = 4
         MarriageAttack = 5
+        Editmode = 6
+        ' The same modes under the names the hit rules use.
+        Peace = Peaceful
+        Group = GroupAttack
+        Guild = GuildAttack
+        RedBlue = RedBrownAttack
+        All = AttackAll
     End Enum
     Public AttackMode As AttackModes
 
@@ -237,6 +244,7 @@ Public Class clsPlayer
                 BagItems(Counter).PlusPoisonEvasion = Reader("PlusPoisonEvasion")
                 BagItems(Counter).PlusPoisonRecov = Reader("PlusPoisonRecov")
                 BagItems(Counter).PlusSC = Reader("PlusSC")
+                PlayerItemList(BagItems(Counter).ItemID) = BagItems(Counter)
 
                 Counter += 1
             End While
@@ -310,6 +318,7 @@ Public Class clsPlayer
                 Equipment(Counter).PlusSC = Reader("PlusSC")
 
                 AddItemStats(Equipment(Counter))
+                PlayerItemList(Equipment(Counter).ItemID) = Equipment(Counter)
             End While
             Reader.Close()
             Cmd.Dispose()

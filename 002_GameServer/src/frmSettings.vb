@@ -55,7 +55,37 @@ Public Class frmSettings
         Kill(Config.ConfigFile)
 
         Dim writer As TextWriter = File.CreateText(Config.ConfigFile)
-        Dim sline As String
+        Dim sline As String = "[Server]" & vbNewLine & _
+            "ServerName=" & Config.ServerName & vbNewLine & _
+            "LoginIP=" & Config.LoginIP & vbNewLine & _
+            "LoginPort=" & Config.LoginPort & vbNewLine & _
+            "ClientVersion=" & Config.ClientVersion & vbNewLine & _
+            "EnableLogging=" & Config.EnableLogging & vbNewLine & _
+            "LogDir=" & Config.LogDir & vbNewLine & vbNewLine & _
+            "[SelChar]" & vbNewLine & _
+            "SelcharIp=" & Config.SelChrIP & vbNewLine & _
+            "SelcharPort=" & Config.SelChrPort & vbNewLine & vbNewLine & _
+            "[GameServer]" & vbNewLine & _
+            "GameServerIP=" & Config.GameIP & vbNewLine & _
+            "GameServerPort=" & Config.GamePort & vbNewLine & vbNewLine & _
+            "[SQL]" & vbNewLine & _
+            "SqlLogin=" & Config.SQLLogin & vbNewLine & _
+            "SqlPass=" & Config.SQLPass & vbNewLine & _
+            "SqlIp=" & Config.SQLIP & vbNewLine & vbNewLine & _
+            "[Game]" & vbNewLine & _
+            "MapFolder=" & Config.MapFolder & vbNewLine & _
+            "NpcFolder=" & Config.NpcFolder & vbNewLine & _
+            "DropItemsFolder=" & Config.DropItemsFolder & vbNewLine & _
+            "ShoutLevel=" & Config.ShoutLevel & vbNewLine & _
+            "StartMap=" & Config.StartMap & vbNewLine & _
+            "StartX=" & Config.StartX & vbNewLine & _
+            "StartY=" & Config.StartY & vbNewLine & _
+            "StartGold=" & Config.StartGold & vbNewLine & _
+            "StartItem1=" & Config.StartItem1 & vbNewLine & _
+            "StartItem2=" & Config.StartItem2 & vbNewLine & _
+            "StartItem3=" & Config.StartItem3 & vbNewLine & _
+            "StartItem4=" & Config.StartItem4 & vbNewLine & _
+            "StartItem5=" & Config.StartItem5
 
         writer.Write(sline)
         writer.Close()

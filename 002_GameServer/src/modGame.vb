@@ -63,6 +63,15 @@ Module modGame
         MaxExpList(50) = 4500000000
     End Sub
 
+    ''' <summary>
+    ''' A player's items enter PlayerItemList as its LoadBagItems and LoadEquipmentItems read them,
+    ''' the same objects as in BagItems and Equipment; at start no player is in and nothing lies on
+    ''' the floor, so the list starts empty.
+    ''' </summary>
+    Public Sub LoadPlayerItems()
+        PlayerItemList.Clear()
+    End Sub
+
     Public Sub LoadNotice()
         ' The path is relative and resolves against the process working directory. A missing file
         ' leaves Notice as it was.

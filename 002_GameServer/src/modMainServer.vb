@@ -817,7 +817,7 @@ Module modMainServer
         If ObjectList(targetId).GetType Is targetmonster.GetType Then targetRace = Races.Monster
         If ObjectList(targetId).GetType Is targetNpc.GetType Then targetRace = Races.Npc
 
-        If MyMap.MapMode = MapModes.Safezone And targetRace = Races.Player Then Exit Sub
+        If MyMap.MapMode = modMap.MapModes.Safezone And targetRace = Races.Player Then Exit Sub
 
         Select Case targetRace
             Case Races.Player

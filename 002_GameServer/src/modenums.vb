@@ -219,6 +219,40 @@ Module Modenums
     ''' Paralysis is 3 here; the namespace-level Poisons has no 0 or 3, though the members both
     ''' share keep the same values.
     ''' </summary>
+    ''' <summary>
+    ''' The race an appear (146) or disappear (145) packet names, as the client dispatches on it.
+    ''' </summary>
+    Enum AppearOptions
+        PlayerAppears = 1
+        NPCAppears = 2
+        MonsterAppears = 3
+    End Enum
+
+    Enum DisappearOptions
+        PlayerDisappears = 1
+        NPCDisappears = 2
+        MonsterDisappears = 3
+    End Enum
+
+    ''' <summary>
+    ''' The chat colour (the client's wParam) of a game master's global message.
+    ''' </summary>
+    Enum ChatType
+        [Global] = 1
+    End Enum
+
+    ''' <summary>
+    ''' The wear and take-off refusal for an item the server can't find, beside the 1, 3 and 4
+    ''' that CanItemBeWorn returns.
+    ''' </summary>
+    Enum PutOnError
+        ErrorAssigning = 2
+    End Enum
+
+    Enum TakeOffError
+        ErrorAssigning = 2
+    End Enum
+
     Enum Poisons
         [None] = 0
         [Health] = 1
