@@ -51,7 +51,18 @@ Public Class Form1
     End Sub
 
     Public Sub UpdateUserCount()
+        ' Called from the socket threads; the label is drawn on the form's own thread.
+        If InvokeRequired Then BeginInvoke(New MethodInvoker(AddressOf UpdateUserCount)) : Exit Sub
         lblUserCount.Text = "User Count: " & UserCount.ToString
+    End Sub
+
+    ''' <summary>
+    ''' Adds or removes a player's name in the list; a socket thread hands the change to the
+    ''' form's thread.
+    ''' </summary>
+    Public Sub ListPlayer(ByVal Name As String, ByVal Present As Boolean)
+        If InvokeRequired Then BeginInvoke(New Action(Of String, Boolean)(AddressOf ListPlayer), Name, Present) : Exit Sub
+        If Present Then lstPlayers.Items.Add(Name) Else lstPlayers.Items.Remove(Name)
     End Sub
 
     Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click

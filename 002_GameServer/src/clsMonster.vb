@@ -1106,9 +1106,10 @@ Module modMonster
     Public Sub SpawnMonster(ByVal tMonster As clsMonster, ByVal tX As Short, ByVal tY As Short, ByVal tMap As String)
         Dim Found As Boolean = False
 
-        ' New ids are MonsterList.Count, so they run 0, 1, 2 and so on while nothing is removed
-        ' from MonsterList. A monster that already has an id keeps it and is not added again.
-        If tMonster.MobId = -1 Then tMonster.MobId = MonsterList.Count
+        ' New ids are 40000 + MonsterList.Count, so they run 40000, 40001 and so on while nothing
+        ' is removed from MonsterList, clear of the players' socket slots and the NPCs' 30000 up
+        ' in ObjectList. A monster that already has an id keeps it and is not added again.
+        If tMonster.MobId = -1 Then tMonster.MobId = 40000 + MonsterList.Count
         If Not ObjectList.Contains(tMonster.MobId) Then
             ObjectList.Add(tMonster.MobId, tMonster)
             MonsterList.Add(tMonster.MobId, tMonster.Name)

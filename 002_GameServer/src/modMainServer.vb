@@ -186,7 +186,7 @@ Module modMainServer
             UserCount = UserCount - 1
             FrmMain.UpdateUserCount()
             PlayerList.Remove(Player.Name)
-            FrmMain.lstPlayers.Items.Remove(Player.Name)
+            FrmMain.ListPlayer(Player.Name, False)
             ObjectList.Remove(State.Index)
             Socket.Lst.Remove(State.Index)
         Else
@@ -231,7 +231,6 @@ Module modMainServer
                         Socket.Lst.SetLogin(State.Index, Id)
                         Socket.Lst.SetCharacter(State.Index, CharNick)
                         AddLog("User Connected", CharNick & " has connected to the server.")
-                        FrmMain.lstPlayers.Items.Add(CharNick)
                     Else
                         AddLog("Error", Id & " tried to login onto " & CharNick & " from a different account.")
                         Packets.SendNoticeFail(State.Index)
@@ -270,6 +269,7 @@ Module modMainServer
         If ObjectList.Contains(State.Index) = False Then
             ObjectList.Add(State.Index, Player)
             PlayerList.Add(CharNick, State.Index)
+            FrmMain.ListPlayer(CharNick, True)
         End If
 
         Dim CurrentMap As Map = Maps(Player.Map)

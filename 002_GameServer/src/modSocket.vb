@@ -165,7 +165,7 @@ Module modSocket
 
         ''' <summary>
         ''' A zero-byte read closes the socket and raises onDisconnect. Otherwise the next receive
-        ''' is posted before onDataArrival runs.
+        ''' is posted after onDataArrival runs.
         ''' </summary>
         Private Sub Recieve(ByVal ar As IAsyncResult)
 
@@ -187,6 +187,8 @@ Module modSocket
             Data = State.Buffer
 
             If NumBytes = 0 Then
+                ' A connection the server closed itself has had its onDisconnect already.
+                If Lst.Item(State.Index) IsNot State Then Exit Sub
                 Try
                     State.WSocket.Shutdown(Net.Sockets.SocketShutdown.Both)
                 Catch e As Exception
@@ -199,14 +201,16 @@ Module modSocket
                 Exit Sub
             End If
 
+            ' Handled before the next receive is posted, so that read can neither overwrite this
+            ' buffer nor overtake this packet.
+            RaiseEvent onDataArrival(Data, State)
+
             Try
                 'Continue to recieve data
                 State.WSocket.BeginReceive(State.Buffer, 0, MaxPacketSize, Net.Sockets.SocketFlags.None, AddressOf Recieve, State)
             Catch ex As Exception
 
             End Try
-
-            RaiseEvent onDataArrival(Data, State)
         End Sub
 
         ''' <summary>
@@ -267,7 +271,8 @@ Module modSocket
 
             Dim NumBytes As Integer
             Dim State As State = ar.AsyncState
-            NumBytes = State.WSocket.EndSend(ar)
+            ' A socket closed while the send was under way ends it here too.
+            Try : NumBytes = State.WSocket.EndSend(ar) : Catch : End Try
             State.Sending = False
 
             RaiseEvent onSendComplete(State)
@@ -284,9 +289,9 @@ Module modSocket
 
             If State Is Nothing OrElse State.WSocket.Connected = False Then Exit Sub
 
+            RaiseEvent onDisconnect(State)
             State.WSocket.Shutdown(Net.Sockets.SocketShutdown.Both)
             State.WSocket.Close()
-            RaiseEvent onDisconnect(State)
 
         End Sub
 
@@ -299,9 +304,12 @@ Module modSocket
 
             If State Is Nothing Then Exit Sub
 
-            State.WSocket.Close()
-
+            ' Raised before the close, so the failed receive that follows finds the slot freed; a
+            ' send under way (the status socket's user count) is let finish first.
+            SpinWait.SpinUntil(Function() Not State.Sending, 1000)
             RaiseEvent onDisconnect(State)
+
+            State.WSocket.Close()
 
         End Sub
         ''' <summary>
@@ -442,6 +450,6 @@ Module modSocket
 
     Public QueueThread As System.Threading.Thread
 
-    Private MaxPacketSize As Integer
+    Private MaxPacketSize As Integer = 10240
 
 End Module

@@ -37,8 +37,15 @@ Public Module ServerHost
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
-        Throw New TimeoutException("No log line with " & Text)
+        Throw New TimeoutException("No log line with " & Text & ":" & vbLf & String.Join(vbLf, LogLines(Log)))
     End Sub
+
+    Public Function LogLines(ByVal Log As ListBox) As List(Of String)
+        LogLines = New List(Of String)
+        For Index As Integer = 0 To Log.Items.Count - 1
+            LogLines.Add(CStr(Log.Items(Index)))
+        Next
+    End Function
 
     Public Sub WaitFor(ByVal Condition As Func(Of Boolean))
         Dim Until As Date = Now.AddSeconds(10)

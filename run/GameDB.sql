@@ -1,0 +1,136 @@
+-- The GameDB catalog the game server reads: its maps, doors, NPCs, item templates, monsters and spawns.
+CREATE TABLE TBL_Maps (
+    Filename TEXT NOT NULL DEFAULT '',
+    MapName TEXT NOT NULL DEFAULT '',
+    LightMode INTEGER NOT NULL DEFAULT 0,
+    NoRandomMove TEXT NOT NULL DEFAULT 'False',
+    NoRecall TEXT NOT NULL DEFAULT 'False',
+    NoReconnect TEXT,
+    NoPositionMove TEXT NOT NULL DEFAULT 'False',
+    NeedFlag INTEGER NOT NULL DEFAULT 0,
+    MapQuest TEXT,
+    Mining TEXT NOT NULL DEFAULT 'False',
+    MapMode INTEGER NOT NULL DEFAULT 0,
+    NeedHole TEXT
+);
+
+CREATE TABLE TBL_MapDoors (
+    MapName TEXT NOT NULL DEFAULT '',
+    X INTEGER NOT NULL DEFAULT 0,
+    Y INTEGER NOT NULL DEFAULT 0,
+    TargetMap TEXT NOT NULL DEFAULT '',
+    TargetX INTEGER NOT NULL DEFAULT 0,
+    TargetY INTEGER NOT NULL DEFAULT 0
+);
+
+CREATE TABLE TBL_Npc (
+    Filename TEXT NOT NULL DEFAULT '',
+    Name TEXT NOT NULL DEFAULT '',
+    Map TEXT NOT NULL DEFAULT '',
+    X INTEGER NOT NULL DEFAULT 0,
+    Y INTEGER NOT NULL DEFAULT 0,
+    Looks INTEGER NOT NULL DEFAULT 0,
+    Tax TEXT NOT NULL DEFAULT 'False'
+);
+
+CREATE TABLE TBL_Items (
+    [Index] INTEGER NOT NULL DEFAULT 0,
+    Name TEXT NOT NULL DEFAULT '',
+    Type INTEGER NOT NULL DEFAULT 0,
+    Type2 INTEGER NOT NULL DEFAULT 0,
+    Weight INTEGER NOT NULL DEFAULT 0,
+    Holy INTEGER NOT NULL DEFAULT 0,
+    Inten INTEGER NOT NULL DEFAULT 0,
+    Luck INTEGER NOT NULL DEFAULT 0,
+    Looks INTEGER NOT NULL DEFAULT 0,
+    OnLooks INTEGER NOT NULL DEFAULT 0,
+    DuraMax INTEGER NOT NULL DEFAULT 0,
+    Agility INTEGER NOT NULL DEFAULT 0,
+    Accuracy INTEGER NOT NULL DEFAULT 0,
+    AC INTEGER NOT NULL DEFAULT 0,
+    MaxAC INTEGER NOT NULL DEFAULT 0,
+    AMC INTEGER NOT NULL DEFAULT 0,
+    MaxAMC INTEGER NOT NULL DEFAULT 0,
+    DC INTEGER NOT NULL DEFAULT 0,
+    MaxDC INTEGER NOT NULL DEFAULT 0,
+    MC INTEGER NOT NULL DEFAULT 0,
+    MaxMC INTEGER NOT NULL DEFAULT 0,
+    SC INTEGER NOT NULL DEFAULT 0,
+    MaxSC INTEGER NOT NULL DEFAULT 0,
+    HP INTEGER NOT NULL DEFAULT 0,
+    MaxHP INTEGER NOT NULL DEFAULT 0,
+    MP INTEGER NOT NULL DEFAULT 0,
+    MaxMP INTEGER NOT NULL DEFAULT 0,
+    HPRecovery INTEGER NOT NULL DEFAULT 0,
+    MPRecovery INTEGER NOT NULL DEFAULT 0,
+    PoisonRecovery INTEGER NOT NULL DEFAULT 0,
+    PoisonEvasion INTEGER NOT NULL DEFAULT 0,
+    MagicEvasion INTEGER NOT NULL DEFAULT 0,
+    ASpeed INTEGER NOT NULL DEFAULT 0,
+    HPLeech INTEGER NOT NULL DEFAULT 0,
+    MPLeech INTEGER NOT NULL DEFAULT 0,
+    BWeight INTEGER NOT NULL DEFAULT 0,
+    HWeight INTEGER NOT NULL DEFAULT 0,
+    NeedType INTEGER NOT NULL DEFAULT 0,
+    NeedAmount INTEGER NOT NULL DEFAULT 0,
+    Price INTEGER NOT NULL DEFAULT 0,
+    Stock INTEGER NOT NULL DEFAULT 0
+);
+
+CREATE TABLE TBL_Monster (
+    Name TEXT NOT NULL DEFAULT '',
+    AttackType INTEGER NOT NULL DEFAULT 0,
+    AttackStyle INTEGER NOT NULL DEFAULT 0,
+    AttackStyle2 INTEGER NOT NULL DEFAULT 0,
+    AttackImg INTEGER NOT NULL DEFAULT 0,
+    MobImg INTEGER NOT NULL DEFAULT 0,
+    Level INTEGER NOT NULL DEFAULT 0,
+    Tamable TEXT NOT NULL DEFAULT 'False',
+    Undead TEXT NOT NULL DEFAULT 'False',
+    Visibility INTEGER NOT NULL DEFAULT 0,
+    Exp INTEGER NOT NULL DEFAULT 0,
+    HP INTEGER NOT NULL DEFAULT 0,
+    MP INTEGER NOT NULL DEFAULT 0,
+    AC INTEGER NOT NULL DEFAULT 0,
+    AMC INTEGER NOT NULL DEFAULT 0,
+    DC INTEGER NOT NULL DEFAULT 0,
+    MaxDC INTEGER NOT NULL DEFAULT 0,
+    MC INTEGER NOT NULL DEFAULT 0,
+    MaxMC INTEGER NOT NULL DEFAULT 0,
+    SC INTEGER NOT NULL DEFAULT 0,
+    MaxSC INTEGER NOT NULL DEFAULT 0,
+    Agility INTEGER NOT NULL DEFAULT 0,
+    Accuracy INTEGER NOT NULL DEFAULT 0,
+    WalkSpeed INTEGER NOT NULL DEFAULT 0,
+    WalkSteps INTEGER NOT NULL DEFAULT 0,
+    WalkWait INTEGER NOT NULL DEFAULT 0,
+    AttackSpeed INTEGER NOT NULL DEFAULT 0,
+    ViewRange INTEGER NOT NULL DEFAULT 0
+);
+
+CREATE TABLE TBL_Mongen (
+    Name TEXT NOT NULL DEFAULT '',
+    Map TEXT NOT NULL DEFAULT '',
+    Range INTEGER NOT NULL DEFAULT 0,
+    X INTEGER NOT NULL DEFAULT 0,
+    Y INTEGER NOT NULL DEFAULT 0,
+    Respawn INTEGER NOT NULL DEFAULT 0,
+    Amount INTEGER NOT NULL DEFAULT 0
+);
+
+-- One 40 x 40 map, the client's first map "0", with a door at 15,10 to 20,20.
+INSERT INTO TBL_Maps (Filename, MapName) VALUES ('0', 'Village');
+INSERT INTO TBL_MapDoors (MapName, X, Y, TargetMap, TargetX, TargetY) VALUES ('0', 15, 10, '0', 20, 20);
+
+INSERT INTO TBL_Npc (Filename, Name, Map, X, Y, Looks) VALUES ('Guide', 'Guide', '0', 12, 12, 1);
+
+-- Type: 2 Potion, 5 Weapon, 6 Armour (Type2 1 male, 2 female), 7 Helmet, 13 Candle.
+INSERT INTO TBL_Items ([Index], Name, Type, Type2, Weight, Looks, OnLooks, DuraMax, DC, MaxDC) VALUES (1, 'WoodenSword', 5, 0, 5, 1, 1, 5000, 2, 5);
+INSERT INTO TBL_Items ([Index], Name, Type, Type2, Weight, Looks, OnLooks, DuraMax, AC, MaxAC) VALUES (2, 'BaseDress(M)', 6, 1, 5, 2, 1, 5000, 2, 2);
+INSERT INTO TBL_Items ([Index], Name, Type, Type2, Weight, Looks, OnLooks, DuraMax, AC, MaxAC) VALUES (3, 'BaseDress(F)', 6, 2, 5, 3, 2, 5000, 2, 2);
+INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax) VALUES (4, 'Candle', 13, 1, 4, 1000);
+INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax, HP) VALUES (5, 'HPotion', 2, 1, 5, 1000, 20);
+INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax, AC, MaxAC, NeedType, NeedAmount) VALUES (6, 'IronHelmet', 7, 2, 6, 5000, 1, 2, 0, 10);
+
+INSERT INTO TBL_Monster (Name, MobImg, Level, Exp, HP, DC, MaxDC, Accuracy, WalkSpeed, WalkSteps, WalkWait, AttackSpeed, ViewRange) VALUES ('Hen', 1000, 1, 150, 5, 1, 2, 5, 1000, 1, 2000, 2000, 5);
+INSERT INTO TBL_Mongen (Name, Map, Range, X, Y, Respawn, Amount) VALUES ('Hen', '0', 2, 25, 25, 60, 1);
