@@ -1162,7 +1162,7 @@ Module modMonster
                     tPlayer = ObjectList(tId)
                     ' Each nearby player records the id in LocalObjects before the appear packet
                     ' is sent.
-                    tPlayer.LocalObjects.Add(tMonster.MobId, tMonster.MobId)
+                    AddLocalObject(tPlayer.LocalObjects, tMonster.MobId)
                     Packets.SendAppears(tId, tMonster.MobId, 3, GetMonsterBuffer(tMonster))
                     tList.Add(tId, "")
                 End If

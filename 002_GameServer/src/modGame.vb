@@ -597,6 +597,35 @@ Module modGame
     End Function
 
     ''' <summary>
+    ''' Adds an id to a table keyed as GetLocalObjects keys it: each kind under its own counter,
+    ''' 0 up, of the id's own type (Integer players, Short NPCs, Long monsters).
+    ''' </summary>
+    Public Sub AddLocalObject(ByVal Table As Hashtable, ByVal Id As Object)
+        If Not Table.ContainsValue(Id) Then RenumberLocalObjects(Table, Id, True)
+    End Sub
+
+    Public Sub RemoveLocalObject(ByVal Table As Hashtable, ByVal Id As Object)
+        RenumberLocalObjects(Table, Id, False)
+    End Sub
+
+    ''' <summary>
+    ''' Takes Id out of its kind's entries, adds it back when Keep, and keys that kind 0 up again.
+    ''' </summary>
+    Private Sub RenumberLocalObjects(ByVal Table As Hashtable, ByVal Id As Object, ByVal Keep As Boolean)
+        Dim Ids As New ArrayList
+        For Each Key As Object In New ArrayList(Table.Keys)
+            If Key.GetType Is Id.GetType Then
+                If Not Table(Key).Equals(Id) Then Ids.Add(Table(Key))
+                Table.Remove(Key)
+            End If
+        Next
+        If Keep Then Ids.Add(Id)
+        For Count As Integer = 0 To Ids.Count - 1
+            Table.Add(Convert.ChangeType(Count, Id.GetType), Ids(Count))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns StateIds of every player in range, the caller included, under Integer keys 0 to
     ''' Count - 1.
     ''' </summary>

@@ -11,15 +11,12 @@ Module modGameMaster
         Public Sub GMShout(ByVal GMName As String, ByVal Message As String)
             ' An empty message returns before anything is sent.
             If Message = vbNullString Then Exit Sub
-            Dim i As Integer
             Dim tPlayer As New clsPlayer
             If UserCount = 0 Then Exit Sub
-            ' Visits slots 0 to UserCount - 1 and skips empty ones. A GM named "A" sending "hi"
-            ' gives "(*)[A] hi".
-            Do Until i = UserCount
-                If Not ObjectList(i) Is Nothing Then Packets.SendChatMessage(-1, ChatType.Global, "(*)[" & GMName & "] " & Message, i)
-                i += 1
-            Loop
+            ' Visits every player in the world. A GM named "A" sending "hi" gives "(*)[A] hi".
+            For Each i As Integer In New ArrayList(PlayerList.Values)
+                Packets.SendChatMessage(-1, ChatType.Global, "(*)[" & GMName & "] " & Message, i)
+            Next
         End Sub
 
         Sub SpawnMob(ByVal tMonsterName As String, ByVal tAmount As String, ByVal tX As Integer, ByVal tY As Integer, ByVal tMap As String)
@@ -51,22 +48,22 @@ Module modGameMaster
 
             Dim MobStats As clsMobStats = MonsterStatsList(tMonsterName)
 
-            Dim TempMonster As New clsMonster
-            TempMonster.Name = tMonsterName
-            TempMonster.Exp = MobStats.Exp
-            TempMonster.HP = MobStats.MaxHP
-            TempMonster.MP = MobStats.MaxMP
-            TempMonster.Light = 0
-            TempMonster.NameColour = NameColours.White
-            TempMonster.IsDead = False
-            TempMonster.PetOwner = Player.Name
-            TempMonster.IsPet = True
-
             ' The tile ahead of the player's facing is computed once, so every pet in the batch
             ' spawns on that same tile.
             Dim NewPos As Point = IsNextWalkDir(Player.Dir, New Point(Player.X, Player.Y))
 
             For i = 1 To Amount
+                ' Each pet is its own monster.
+                Dim TempMonster As New clsMonster
+                TempMonster.Name = tMonsterName
+                TempMonster.Exp = MobStats.Exp
+                TempMonster.HP = MobStats.MaxHP
+                TempMonster.MP = MobStats.MaxMP
+                TempMonster.Light = 0
+                TempMonster.NameColour = NameColours.White
+                TempMonster.IsDead = False
+                TempMonster.PetOwner = Player.Name
+                TempMonster.IsPet = True
                 TempMonster.Dir = Rand(0, 7)
                 SpawnMonster(TempMonster, NewPos.X, NewPos.Y, Player.Map)
             Next

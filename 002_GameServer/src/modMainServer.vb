@@ -322,7 +322,7 @@ Module modMainServer
                         If Player.LocalObjects.ContainsValue(StateID) = False And Containers2.Contains(StateID) = False Then
                             PlayerInMap = ObjectList(StateID)
                             If PlayerInMap.LocalObjects.ContainsValue(Player.StateId) = False Then
-                                PlayerInMap.LocalObjects.Add(Player.StateId, Player.StateId)
+                                AddLocalObject(PlayerInMap.LocalObjects, Player.StateId)
                                 Packets.SendAppears(PlayerInMap.StateId, Player.StateId, AppearOptions.PlayerAppears, GetPlayerBuffer(Player))
                                 Packets.SendPlayerLookChanged(PlayerInMap.StateId, Player.StateId, GetPlayerLooks(Player))
                             End If
@@ -412,8 +412,8 @@ Module modMainServer
                 Dim StateID As Integer = Player.LocalObjects(A)
                 If Containers.Contains(StateID) = False Then
                     PlayerInMap = ObjectList(StateID)
-                    PlayerInMap.LocalObjects.Remove(Player.StateId)
-                    Player.LocalObjects.Remove(StateID)
+                    RemoveLocalObject(PlayerInMap.LocalObjects, Player.StateId)
+                    Player.LocalObjects.Remove(A)
 
                     Packets.SendDisappear(StateID, Player.StateId, DisappearOptions.PlayerDisappears)
                     Containers.Add(StateID, "")
@@ -559,7 +559,7 @@ Module modMainServer
                             If Player.LocalObjects.ContainsValue(StateID2) = False And Containers2.Contains(StateID2) = False Then
                                 PlayerInMap = ObjectList(StateID2)
                                 If PlayerInMap.LocalObjects.ContainsValue(Player.StateId) = False Then
-                                    PlayerInMap.LocalObjects.Add(Player.StateId, Player.StateId)
+                                    AddLocalObject(PlayerInMap.LocalObjects, Player.StateId)
                                     Packets.SendAppears(PlayerInMap.StateId, Player.StateId, AppearOptions.PlayerAppears, GetPlayerBuffer(Player))
                                     Packets.SendPlayerLookChanged(PlayerInMap.StateId, Player.StateId, GetPlayerLooks(Player))
                                 End If
@@ -608,7 +608,7 @@ Module modMainServer
                         If Not ObjectList(StateID2) Is Nothing And Containers3.ContainsValue(StateID2) = False And Containers2.Contains(StateID2) = False And Not StateID2 = Player.StateId Then
                             PlayerInMap = ObjectList(StateID2)
                             If PlayerInMap.LocalObjects.ContainsValue(Player.StateId) = True Then
-                                PlayerInMap.LocalObjects.Remove(Player.StateId)
+                                RemoveLocalObject(PlayerInMap.LocalObjects, Player.StateId)
                                 Packets.SendDisappear(StateID2, Player.StateId, DisappearOptions.PlayerDisappears)
                             End If
 

@@ -51,6 +51,8 @@ Module modSocket
             GameServer = New System.Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
             Try
                 With GameServer
+                    ' Lets a restarted server bind while the last run's connections wait out.
+                    .SetSocketOption(Net.Sockets.SocketOptionLevel.Socket, Net.Sockets.SocketOptionName.ReuseAddress, True)
                     .Bind(GSEP)
                     ' Allows up to 1000 pending connections; the OS may cap this lower.
                     .Listen(1000)
@@ -396,7 +398,8 @@ Module modSocket
         End Function
 
         ''' <summary>
-        ''' Clears the slot so Add can reuse it. Index always drops by one.
+        ''' Clears the slot so Add can reuse it. Index drops by one only when the highest slot is
+        ''' freed, so slots above a freed one stay in the table.
         ''' </summary>
         Public Function Remove(ByVal Index2 As Integer) As Long 'Removes an item at the specified index
             Lst(Index2).State = Nothing
@@ -404,7 +407,7 @@ Module modSocket
             Lst(Index2).Character = ""
             Lst(Index2).IP = ""
 
-            Index -= 1
+            If Index2 = Index Then Index -= 1
         End Function
 
         Public Function Item(ByVal Index2 As Integer) As State 'Gets a socket at a certain index
