@@ -132,5 +132,5 @@ INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax) VALUES (4, '
 INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax, HP) VALUES (5, 'HPotion', 2, 1, 5, 1000, 20);
 INSERT INTO TBL_Items ([Index], Name, Type, Weight, Looks, DuraMax, AC, MaxAC, NeedType, NeedAmount) VALUES (6, 'IronHelmet', 7, 2, 6, 5000, 1, 2, 0, 10);
 
-INSERT INTO TBL_Monster (Name, MobImg, Level, Exp, HP, DC, MaxDC, Accuracy, WalkSpeed, WalkSteps, WalkWait, AttackSpeed, ViewRange) VALUES ('Hen', 1000, 1, 150, 5, 1, 2, 5, 1000, 1, 2000, 2000, 5);
+INSERT INTO TBL_Monster (Name, AttackStyle, MobImg, Level, Exp, HP, DC, MaxDC, Accuracy, WalkSpeed, WalkSteps, WalkWait, AttackSpeed, ViewRange) VALUES ('Hen', 1, 1000, 1, 150, 5, 1, 2, 5, 1000, 1, 2000, 2000, 5);
 INSERT INTO TBL_Mongen (Name, Map, Range, X, Y, Respawn, Amount) VALUES ('Hen', '0', 2, 25, 25, 60, 1);

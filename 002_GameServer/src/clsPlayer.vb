@@ -508,12 +508,12 @@ SkipItem:
         'Get Item Info
         Dim ItemStats As clsItem = ItemStatList(Item.ItemIndex)
 
-        'Remove Item From Bag
-        RemoveItemFromBag(Item)
-
-        'Check if Item can be worn
+        'Check if Item can be worn; a refused item stays in the bag
         Dim Result As Byte = CanItemBeWorn(ItemStats, Slot)
         If Result <> 0 Then Return Result
+
+        'Remove Item From Bag
+        RemoveItemFromBag(Item)
 
         'Do item
         Item.Character = Name
@@ -627,6 +627,9 @@ SkipItem:
                 If Not NewMap.ObjectList.Contains(tX & "/" & tY & "/" & c) Then
                     'Make Disappear
                     ProcessPlayerDisappear(StateId)
+                    For Layer As Integer = 0 To 9
+                        If Equals(OldMap.ObjectList(X & "/" & Y & "/" & Layer), StateId) Then OldMap.ObjectList.Remove(X & "/" & Y & "/" & Layer)
+                    Next
                     Me.Map = tMap
                     X = tX
                     Y = tY
@@ -635,6 +638,7 @@ SkipItem:
 
                     NewMap.ObjectList.Add(Me.X & "/" & Me.Y & "/" & c, StateId)
                     modOutgoing.Packets.SendTeleport(StateId, X, Y, NewMap.LightMode, NewMap.MapFilename, NewMap.MapName)
+                    ProcessMyAppears(Socket.Lst.Item(StateId))
                     Exit Do
                 End If
                 c += 1
@@ -805,6 +809,7 @@ SkipItem:
                     MP = CInt(Reader("MP"))
                     Exp = CLng(Reader("CurrentEXP"))
                     PKPoint = CInt(Reader("PKPoint"))
+                    Gold = CLng(Reader("Gold"))
 
                     AllowGroup = CBool(Reader("AllowGroup"))
                     ' The stored number must match the AttackModes values.
@@ -906,6 +911,10 @@ SkipItem:
         End Select
 
         Accuracy = 5
+        ' The stats only items give start again from 0, so CalcItemStats adds them once.
+        Holy = 0 : Inten = 0 : Luck = 0 : ASpeed = 0 : WearWeight = 0
+        HPRecov = 0 : MPRecov = 0 : HPLeech = 0 : MPLeech = 0
+        PoisonEvasion = 0 : PoisonRecov = 0 : MagicEvasion = 0
 
         ' After both pairs run, HP and MP always equal MaxHP and MaxMP, whatever they held before.
         If HP > MaxHP Then HP = MaxHP

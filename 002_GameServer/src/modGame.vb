@@ -505,8 +505,10 @@ Module modGame
             Case "recallmob" 'Recall Mob to you
                 Call GMCommands.RecallMob(GetTok(Message, 1, " "), GetTok(Message, 2, " "), Player)
 
-            Case "move"
-
+            Case "move" 'Move to X Y [Map]
+                Dim MoveMap As String = GetTok(Message, 3, " ")
+                If MoveMap = "failure" Then MoveMap = ""
+                Player.PositionMove(GetTok(Message, 1, " "), GetTok(Message, 2, " "), MoveMap)
             Case "make" 'Make an Item
                 Message = Message.TrimStart(" ")
 

@@ -309,10 +309,6 @@ Module modMainServer
 
         Containers3 = GetLocalObjects(Player.X, Player.Y, Player.Map, 15, 15, Player.StateId)
 
-        If Containers3.Count = 0 Then
-            Exit Sub
-        End If
-
         If CheckTablesMatch(Containers3, Player.LocalObjects) = False Then 'Check if it needs updating
 
             If Containers3.Count <> 0 Then
@@ -475,12 +471,15 @@ Module modMainServer
                 Exit Sub
             End If
         End If
+        ' A door ("TargetMap/TargetX/TargetY") hands the player on to its target cell.
         If MyMap.Doors.Contains(destination.X & "/" & destination.Y) Then
-            AddLog("Maps", "Change map here")
+            Dim Door() As String = Split(MyMap.Doors(destination.X & "/" & destination.Y), "/")
+            Player.PositionMove(CShort(Door(1)), CShort(Door(2)), Door(0))
             Exit Sub
         ElseIf dwSpeed = 2 Then
             If MyMap.Doors.Contains(destination2.X & "/" & destination2.Y) Then
-                AddLog("Maps", "Change map here")
+                Dim Door() As String = Split(MyMap.Doors(destination2.X & "/" & destination2.Y), "/")
+                Player.PositionMove(CShort(Door(1)), CShort(Door(2)), Door(0))
                 Exit Sub
             End If
         End If
@@ -501,7 +500,9 @@ Module modMainServer
             For Tmp As Integer = 0 To 9
                 If CanMove = False Then
                     If AlreadySet = False Then
-                        StateID = CInt(MyMap.ObjectList(Player.X & "/" & Player.Y & "/" & Tmp))
+                        ' The layer the player itself stands on, whichever it is.
+                        If Not Equals(MyMap.ObjectList(Player.X & "/" & Player.Y & "/" & Tmp), Player.StateId) Then Continue For
+                        StateID = Player.StateId
                         AlreadySet = True
                     End If
 
@@ -910,9 +911,6 @@ Module modMainServer
                         Case Races.Monster
                             If Monster.IsDead Then
                                 Packets.SendDied(ObjPlayer.StateId, targetId, targetRace)
-                                Monster.DoDrops()
-                                Player.AddExp(Monster.Exp, Monster.MobId)
-                                ObjectList.Remove(Monster.MobId)
                             Else
                                 Packets.SendStruck(ObjPlayer.StateId, targetRace, GetSmallMonsterBuffer(Monster))
                             End If
@@ -926,6 +924,12 @@ Module modMainServer
                     End Select
                 End If
             Next X
+            ' The kill's drops and experience come once, whoever looks on.
+            If targetRace = Races.Monster AndAlso Monster.IsDead Then
+                Monster.DoDrops()
+                Player.AddExp(Monster.Exp, Monster.MobId)
+                ObjectList.Remove(Monster.MobId)
+            End If
         End If
     End Sub
 
@@ -937,8 +941,8 @@ Module modMainServer
         Dim StateID As Integer
         Dim targetId As Object
         Dim MyMap As Map = Maps(Player.Map)
-        Dim X As Short
-        Dim Y As Short
+        Dim X As Short = Header.nRecog
+        Dim Y As Short = Header.wParam
         Dim tmp As Integer = 0
         If Player.IsDead Or Not Player.X = header.nRecog Or Not Player.Y = header.wParam Or Player.Poison = clsPlayer.Poisons.Paralysis Then
             Packets.SendHitFail(State.Index)
@@ -1008,6 +1012,7 @@ Module modMainServer
                     Dim Containers As Hashtable = GetLocalObjects(Player.X, Player.Y, Player.Map, 15, 15, -1)
                     Dim Containers2 As Hashtable = New Hashtable
                     For A As Integer = 0 To Containers.Count - 1
+                        If Containers(A) Is Nothing Then Continue For
                         Dim StateID As Integer = Containers(A)
                         Dim Buffer As clsPlayer = ObjectList(StateID)
                         If Not Containers2.Contains(StateID) And Not Buffer Is Nothing And Not StateID = Player.StateId Then
@@ -1016,7 +1021,7 @@ Module modMainServer
                             Containers2.Add(StateID, "")
                         End If
                     Next A
-                Case 1
+                Case Else
                     Packets.SendWearItemFail(State.Index, Assigned)
             End Select
         Else
@@ -1040,6 +1045,7 @@ Module modMainServer
                     Dim Containers As Hashtable = GetLocalObjects(Player.X, Player.Y, Player.Map, 15, 15, Player.StateId)
                     Dim Containers2 As Hashtable = New Hashtable
                     For A As Integer = 0 To Containers.Count - 1
+                        If Containers(A) Is Nothing Then Continue For
                         Dim StateID As Integer = Containers(A)
                         Dim Buffer As clsPlayer = ObjectList(StateID)
                         If Not Containers2.Contains(StateID) And Not Buffer Is Nothing And Not StateID = Player.StateId Then
@@ -1084,8 +1090,8 @@ Module modMainServer
                     PlayerInMap = ObjectList(StateID)
                     If Not PlayerInMap Is Nothing And Not Containers2.Contains(StateID) And Not PlayerInMap.StateId = Player.StateId Then
                         Packets.SendRemoveDropItem(PlayerInMap.StateId, ItemID)
-                        Dim Container As Long = GetKeyFromValue(PlayerInMap.LocalDropItems, ItemID)
-                        PlayerInMap.LocalDropItems.Remove(Container)
+                        Dim Container As Object = GetKeyFromValue(PlayerInMap.LocalDropItems, ItemID)
+                        If Container IsNot Nothing Then PlayerInMap.LocalDropItems.Remove(Container)
                         Containers2.Add(StateID, StateID)
                     End If
                 Next A
@@ -1267,6 +1273,7 @@ Module modMainServer
             buffer = buffer & ",HP = " & Player.HP
             buffer = buffer & ",MP = " & Player.MP
             buffer = buffer & ",Gold = " & Player.Gold
+            buffer = buffer & ",PKPoint = " & Player.PKPoint
             buffer = buffer & ", CurrentEXP = " & Player.Exp
             If Player.AllowGroup = False Then
                 buffer = buffer & ", AllowGroup = " & CStr(0)
@@ -1317,7 +1324,7 @@ Module modMainServer
             Dim SqlAccCmd As SqlCommand
             Dim buffer As String
             buffer = "Insert Into TBL_PlayerItems (Character, ItemID, ItemIndex, Dura, MaxDura"
-            buffer &= ",PlusAC, PlusAMC, PlusDC, PlusMC, PlusSC, PlusHoly, PlusInten, PlusLuck, PlusAccuracy, PlusAgility, PlusHPRecov, PlusMPRecov, PlusPoisonRecov, PlusPoisonEvasion, PlusMagicEvasion, PlusASpeed, PlusHPLeech, PlusMPLeech, PlusBWeight, PlusMaxHP, PlusMaxMP"
+            buffer &= ",PlusAC, PlusAMC, PlusDC, PlusMC, PlusSC, PlusHoly, PlusInten, PlusLuck, PlusAccuracy, PlusAgility, PlusHPRecov, PlusMPRecov, PlusPoisonRecov, PlusPoisonEvasion, PlusMagicEvasion, PlusASpeed, PlusHPLeech, PlusMPLeech, PlusBWeight, PlusHWeight, PlusMaxHP, PlusMaxMP"
             buffer &= ",Type, NamePrefix"
             buffer &= ") VALUES("
             buffer &= "@Character, "
@@ -1344,6 +1351,7 @@ Module modMainServer
             buffer &= Item.PlusHPLeech & ", "
             buffer &= Item.PlusMPLeech & ", "
             buffer &= Item.PlusBWeight & ", "
+            buffer &= Item.PlusHWeight & ", "
             buffer &= Item.PlusMaxHP & ", "
             buffer &= Item.PlusMaxMP & ", "
             buffer &= CInt(Item.Type) & ", "

@@ -149,7 +149,7 @@ lbl_readagain2:
 
                                 Do While tempstr Is Nothing = False And Not tempstr.StartsWith("[") And Not tempstr.StartsWith("#")
 
-                                    If strone Is Nothing Then
+                                    If strone = "" Then
                                         strone = tempstr
                                     Else
                                         strone = strone & vbNewLine & tempstr
@@ -390,8 +390,9 @@ SkipLoop5:
                     Else
 
                         ' Every line of NpcIF must pass; the lines are combined with AND. The
-                        ' first line that fails jumps to ElseSay, and the else text is sent
-                        ' instead. Tokens are read from index 0 until GetTok yields "failure".
+                        ' first line that fails jumps to ElseAct, where the else actions run and
+                        ' the else text is sent instead. Tokens are read from index 0 until
+                        ' GetTok yields "failure".
                         Do Until Strcheck = "failure"
 
                             If BooleanValue = False Then
@@ -402,13 +403,13 @@ SkipLoop5:
                             token = token + 1
 
                             If Strcheck = "failure" Then
-                                GoTo Skip
+                                Exit Do
                             Else
                                 If CheckIF(Strcheck, player) = True And BooleanValue = True Then
                                     BooleanValue = True
                                 Else
                                     BooleanValue = False
-                                    GoTo ElseSay
+                                    GoTo ElseAct
                                 End If
                             End If
 
@@ -425,7 +426,7 @@ SkipLoop5:
                         If BooleanValue = True Then
                             CmdActions = GetTok(NpcCode.NpcSub(X).NpcAct, token, vbNewLine)
                             token = token + 1
-                            If CmdActions = "faliure" Then
+                            If CmdActions = "failure" Then
                                 GoTo Skip
                             Else
                                 DoACT(CmdActions, player)
@@ -433,21 +434,22 @@ SkipLoop5:
                         End If
                     Loop
 
-                    If BooleanValue2 = True Then
+                    ' A failed condition jumps here: its #ELSEACT lines run, then its #ELSESAY is sent.
+                    If BooleanValue2 = True Or BooleanValue = True Then
 
                     Else
-
+ElseAct:
                         token = 0
 
                         Do Until CmdElseActions = "failure"
 
-                            If BooleanValue = True Then
+                            If BooleanValue = False Then
                                 CmdElseActions = GetTok(NpcCode.NpcSub(X).NpcElseAct, token, vbNewLine)
                                 token = token + 1
-                                If CmdActions = "faliure" Then
+                                If CmdElseActions = "failure" Then
                                     GoTo Skip
                                 Else
-                                    DoACT(CmdActions, player)
+                                    DoACT(CmdElseActions, player)
                                 End If
                             End If
 

@@ -10,7 +10,7 @@ Public Class EnterTests
     Public Sub StartLoadsTheWorldAndAnswersTheStatusPort()
         Assert.Contains("[Server] Npcs Loaded.", LogLines(Window.lstLog))
         Assert.True(Maps.Contains("0"))
-        Assert.Equal(1, MonsterList.Count)
+        Assert.IsType(Of clsMonster)(ObjectList(40000L))
         WaitFor(Function() UserCount = 0)
         Using Status As New Net.Sockets.TcpClient("127.0.0.1", 25000)
             Dim Buffer(15) As Byte

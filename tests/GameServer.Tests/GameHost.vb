@@ -44,6 +44,27 @@ Public Module GameHost
     End Sub
 
     ''' <summary>
+    ''' A character that has played before, standing at X, Y of map 0 with 30 HP.
+    ''' </summary>
+    Public Sub Place(ByVal Name As String, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Job As Integer = 0, Optional ByVal Gender As Integer = 0, Optional ByVal Gold As Integer = 0)
+        Execute("INSERT INTO TBL_Account (Username, Password, Certification) VALUES (@Value, '" & GenerateHash("pw") & "', '777')", "a" & Name)
+        Execute("INSERT INTO TBL_Chars (LoginID, Character, Class, Gender, Level, Map, X, Y, HomeMap, HomeX, HomeY, HP, MP, Gold) VALUES ('a" & Name & "', @Value, " & Job & ", " & Gender & ", 1, '0', " & X & ", " & Y & ", '0', 10, 10, 30, 10, " & Gold & ")", Name)
+    End Sub
+
+    ''' <summary>
+    ''' A placed character in the world; Id is its object id there.
+    ''' </summary>
+    Public Function Enter(ByVal Name As String, ByRef Id As Integer) As Client
+        Dim User As New Client(17200)
+        User.Send(127, "a" & Name & "/" & Name & "/777/20051201/pw")
+        User.Expect(125)
+        User.Send(130)
+        Id = CInt(User.Expect(131).Recog)
+        User.Expect(128)
+        Return User
+    End Function
+
+    ''' <summary>
     ''' Connects as the client does after the select-char server: 127 for the notice, then 130.
     ''' </summary>
     Public Function EnterGame(ByVal Login As String, ByVal Name As String) As Client

@@ -1,0 +1,205 @@
+Imports Game_Server
+Imports Xunit
+
+' The in-world jobs, each from a client's packets (as 005's clsSendPacket sends them) to the
+' replies of the mover and of those near.
+Public Class MoveTests
+    Public Sub New()
+        GameHost.Start()
+    End Sub
+
+    <Fact>
+    Public Sub WalkReachesThoseNearAndABlockedCellRefuses()
+        Place("Strider", 5, 20)
+        Place("Watcher", 5, 22)
+        Dim StriderId, WatcherId As Integer
+        Using Strider As Client = Enter("Strider", StriderId), Watcher As Client = Enter("Watcher", WatcherId)
+            Strider.Send(135, "", 6, 20, 2, 1)
+            Dim Move As Reply = Watcher.Expect(147)
+            Assert.Equal(CLng(StriderId), Move.Recog)
+            Assert.Equal("6/20/1", Move.Body)
+            ' Left of x 1 is the map's blocked border.
+            Place("Edger", 1, 5)
+            Dim EdgerId As Integer
+            Using Edger As Client = Enter("Edger", EdgerId)
+                Edger.Send(135, "", 0, 5, 6, 1)
+                Dim Refused As Reply = Edger.Expect(148)
+                Assert.Equal(1L, Refused.Recog)
+                Assert.Equal(5, Refused.Param)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DoorCellHandsThePlayerToItsTarget()
+        Place("Doorman", 14, 10)
+        Dim Id As Integer
+        Using User As Client = Enter("Doorman", Id)
+            User.Send(135, "", 15, 10, 2, 1)
+            Dim Teleport As Reply = User.Expect(185)
+            Assert.Equal(20, Teleport.Param)
+            Assert.Equal(20, Teleport.Tag)
+            Dim Moved As clsPlayer = ObjectList(Id)
+            Assert.Equal(20, CInt(Moved.X))
+            Assert.False(CType(Maps("0"), modMap.Map).ObjectList.ContainsValue(Id) AndAlso CType(Maps("0"), modMap.Map).ObjectList.Contains("14/10/0"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayerOnASharedCellCanStillMove()
+        Place("Lower", 7, 30)
+        Place("Upper", 7, 30)
+        Dim LowerId, UpperId As Integer
+        Using Lower As Client = Enter("Lower", LowerId), Upper As Client = Enter("Upper", UpperId)
+            Assert.True(CType(Maps("0"), modMap.Map).ObjectList.Contains("7/30/1"))
+            Upper.Send(135, "", 8, 30, 2, 1)
+            Dim Move As Reply = Lower.Expect(147)
+            Assert.Equal(CLng(UpperId), Move.Recog)
+            Assert.Equal("8/30/1", Move.Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TurnReachesThoseNearAndAWrongCellIsRefused()
+        Place("Turner", 3, 25)
+        Place("Viewer", 3, 27)
+        Dim TurnerId, ViewerId As Integer
+        Using Turner As Client = Enter("Turner", TurnerId), Viewer As Client = Enter("Viewer", ViewerId)
+            Turner.Send(143, "", 3, 25, 4)
+            Dim Turn As Reply = Viewer.Expect(141)
+            Assert.Equal(CLng(TurnerId), Turn.Recog)
+            Assert.Equal(4, Turn.Tag)
+            Turner.Send(143, "", 9, 9, 2)
+            Dim Refused As Reply = Turner.Expect(142)
+            Assert.Equal(3L, Refused.Recog)
+            Assert.Equal(4, Refused.Tag)
+        End Using
+    End Sub
+End Class
+
+Public Class ChatTests
+    Public Sub New()
+        GameHost.Start()
+    End Sub
+
+    <Fact>
+    Public Sub LocalChatWhisperAndWho()
+        Place("Talker", 4, 33)
+        Place("Hearer", 5, 33)
+        Dim TalkerId, HearerId As Integer
+        Using Talker As Client = Enter("Talker", TalkerId), Hearer As Client = Enter("Hearer", HearerId)
+            Talker.Send(144, "hello there")
+            Dim Heard As Reply = Hearer.Expect(134)
+            Assert.Equal("Talker: hello there", Heard.Body)
+            Assert.Equal(CLng(TalkerId), Heard.Recog)
+            Assert.Equal("Talker: hello there", Talker.Expect(134).Body)
+            Talker.Send(144, "/Hearer psst")
+            Assert.Equal("Talker=>  psst", Hearer.Expect(134).Body)
+            Talker.Send(144, "/Nobody psst")
+            Assert.Equal("Nobody not found.", Talker.Expect(134).Body)
+            Talker.Send(144, "/who")
+            Assert.StartsWith("Users On: ", Talker.Expect(134).Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShoutNeedsTheShoutLevel()
+        Place("Crier", 4, 35)
+        Place("Listener", 6, 35)
+        Dim CrierId, ListenerId As Integer
+        Using Crier As Client = Enter("Crier", CrierId), Listener As Client = Enter("Listener", ListenerId)
+            Crier.Send(144, "!anyone?")
+            Dim Refused As Reply = Crier.Expect(134)
+            Assert.Equal("You need to be level 2 to shout.", Refused.Body)
+            CType(ObjectList(CrierId), clsPlayer).Level = 2
+            Crier.Send(144, "!anyone?")
+            Assert.Equal("(!)Crier: anyone?", Listener.Expect(134).Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GameMasterCommandsAndNoneForOthers()
+        Place("GameMaster", 3, 15)
+        Place("Pretender", 3, 17)
+        Dim GMId, PretenderId As Integer
+        Using GM As Client = Enter("GameMaster", GMId), Pretender As Client = Enter("Pretender", PretenderId)
+            Pretender.Send(144, "@!fake news")
+            GM.Send(144, "@!real news")
+            ' The pretender's "@" goes nowhere: the first global line is the game master's.
+            Assert.Equal("(*)[GameMaster]  real news", Pretender.Expect(134).Body)
+            GM.Send(144, "@make HPotion 2")
+            Assert.StartsWith("HPotion/", GM.Expect(167).Body)
+            Assert.StartsWith("HPotion/", GM.Expect(167).Body)
+            GM.Send(144, "@move 8 15")
+            Dim Moved As Reply = GM.Expect(185)
+            Assert.Equal(8, Moved.Param)
+            Assert.Equal(15, Moved.Tag)
+            Dim Before As Integer = MonsterList.Count
+            GM.Send(144, "@recallmob Hen 2")
+            WaitFor(Function() MonsterList.Count = Before + 2)
+            Assert.Equal(Before + 2, MonsterList.Count)
+        End Using
+    End Sub
+End Class
+
+Public Class NpcTests
+    Public Sub New()
+        GameHost.Start()
+    End Sub
+
+    <Fact>
+    Public Sub ClickShowsTheMainTextAndAChoiceRunsItsSub()
+        Place("Visitor", 12, 14)
+        Dim Id As Integer
+        Using User As Client = Enter("Visitor", Id)
+            User.Send(154, "", 30000)
+            Dim Say As Reply = User.Expect(152)
+            Assert.Equal(30000L, Say.Recog)
+            Assert.StartsWith("Hello Visitor.", Say.Body)
+            ' Level 1 warrior: the #IF passes, its #ACT gives a potion, its #SAY follows.
+            User.Send(155, "@potion", 30000)
+            Assert.StartsWith("HPotion/", User.Expect(167).Body)
+            Assert.Equal("Take this potion, warrior.", User.Expect(152).Body)
+            User.Send(155, "@exit", 30000)
+            Assert.Equal(30000L, User.Expect(153).Recog)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailedConditionRunsTheElseActionsAndElseText()
+        Place("Pauper", 12, 15, 1, 1, 5)
+        Dim Id As Integer
+        Using User As Client = Enter("Pauper", Id)
+            User.Send(155, "@potion", 30000)
+            Assert.Equal("Potions are for warriors.", User.Expect(152).Body)
+            User.Send(155, "@wealth", 30000)
+            Assert.StartsWith("Candle/", User.Expect(167).Body)
+            Assert.Equal("You are poor: take a candle.", User.Expect(152).Body)
+            User.Send(155, "@candle", 30000)
+            Assert.Equal(171, User.Expect(171).Ident)
+            Assert.Equal("Thank you for the candle, lady.", User.Expect(152).Body)
+            User.Send(155, "@outlaw", 30000)
+            Assert.Equal("You are a good citizen.", User.Expect(152).Body)
+            User.Send(155, "@luck", 30000)
+            Assert.Equal("Not today.", User.Expect(152).Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ActionsMoveSpawnAndShout()
+        Place("Tripper", 13, 12)
+        Dim Id As Integer
+        Using User As Client = Enter("Tripper", Id)
+            User.Send(155, "@trip", 30000)
+            Dim Trip As Reply = User.Expect(185)
+            Assert.Equal(20, Trip.Param)
+            Dim Before As Integer = MonsterList.Count
+            User.Send(155, "@hen", 30000)
+            WaitFor(Function() MonsterList.Count = Before + 1)
+            Assert.Equal(Before + 1, MonsterList.Count)
+            User.Send(155, "@shout", 30000)
+            Assert.Equal("(!)Guide: Hear ye", User.Expect(134).Body)
+            Assert.Equal("(*)[Guide] Hear all", User.Expect(134).Body)
+        End Using
+    End Sub
+End Class
