@@ -441,8 +441,8 @@ SkipItem:
                     'Remove from Map
                     Dim Key As String = GetKeyFromValue(tMap.Drops, ItemID)
                     tMap.Drops.Remove(Key)
-                    Dim ID As Long = GetKeyFromValue(LocalDropItems, ItemID)
-                    LocalDropItems.Remove(ID)
+                    Dim ID As Object = GetKeyFromValue(LocalDropItems, ItemID)
+                    If ID IsNot Nothing Then LocalDropItems.Remove(ID)
                     AddItemToBag(PlayerItem)
                     ' Returns 0 on pickup and 2 for any failure: not on this map, not in
                     ' PlayerItemList, or not on the player's cell.

@@ -104,7 +104,11 @@ Module modMainServer
         For X = LBound(Packets) To UpperBound
             szData = Packets(X)
             If Not szData = "" Then
-                ProcessPacket(szData, State)
+                ' The socket threads and the monster thread share the world's tables: one
+                ' changes them at a time.
+                SyncLock ObjectList
+                    ProcessPacket(szData, State)
+                End SyncLock
             End If
 
         Next X
@@ -162,40 +166,42 @@ Module modMainServer
     End Sub
 
     Private Sub Socket_onDisconnect(ByVal State As State) Handles Socket.onDisconnect
-        Dim Player As clsPlayer = ObjectList(State.Index)
-        If Not Player Is Nothing Then
-            ProcessPlayerDisappear(State.Index)
-            SavePlayerData(Player)
-            SavePlayerItems(Player)
+        SyncLock ObjectList
+            Dim Player As clsPlayer = ObjectList(State.Index)
+            If Not Player Is Nothing Then
+                ProcessPlayerDisappear(State.Index)
+                SavePlayerData(Player)
+                SavePlayerItems(Player)
 
-            Dim CurrentMap As Map = Maps(Player.Map)
+                Dim CurrentMap As Map = Maps(Player.Map)
 
-            Dim Tmp As Integer = 0
-            For X As Integer = 0 To 9
-                If CurrentMap.ObjectList.Contains(Player.X & "/" & Player.Y & "/" & Tmp) Then
-                    If CurrentMap.ObjectList(Player.X & "/" & Player.Y & "/" & Tmp) = Player.StateId Then
-                        CurrentMap.ObjectList.Remove(Player.X & "/" & Player.Y & "/" & Tmp)
+                Dim Tmp As Integer = 0
+                For X As Integer = 0 To 9
+                    If CurrentMap.ObjectList.Contains(Player.X & "/" & Player.Y & "/" & Tmp) Then
+                        If CurrentMap.ObjectList(Player.X & "/" & Player.Y & "/" & Tmp) = Player.StateId Then
+                            CurrentMap.ObjectList.Remove(Player.X & "/" & Player.Y & "/" & Tmp)
+                        End If
                     End If
-                End If
-                Tmp = Tmp + 1
-            Next
+                    Tmp = Tmp + 1
+                Next
 
-            AddLog("User Disconnected", Player.Name & " has left the server.")
-            AddLog("Socket", Socket.Lst.GetIP(State.Index) & " Disconnected.")
-            Log("User Disconnected", "Character: " & Player.Name & " IP: " & Socket.Lst.GetIP(State.Index), 0)
-            UserCount = UserCount - 1
-            FrmMain.UpdateUserCount()
-            PlayerList.Remove(Player.Name)
-            FrmMain.ListPlayer(Player.Name, False)
-            ObjectList.Remove(State.Index)
-            Socket.Lst.Remove(State.Index)
-        Else
-            AddLog("Socket", Socket.Lst.GetIP(State.Index) & " Disconnected.")
-            Log("User Disconnected", "IP: " & Socket.Lst.GetIP(State.Index), 0)
-            UserCount = UserCount - 1
-            FrmMain.UpdateUserCount()
-            Socket.Lst.Remove(State.Index)
-        End If
+                AddLog("User Disconnected", Player.Name & " has left the server.")
+                AddLog("Socket", Socket.Lst.GetIP(State.Index) & " Disconnected.")
+                Log("User Disconnected", "Character: " & Player.Name & " IP: " & Socket.Lst.GetIP(State.Index), 0)
+                UserCount = UserCount - 1
+                FrmMain.UpdateUserCount()
+                PlayerList.Remove(Player.Name)
+                FrmMain.ListPlayer(Player.Name, False)
+                ObjectList.Remove(State.Index)
+                Socket.Lst.Remove(State.Index)
+            Else
+                AddLog("Socket", Socket.Lst.GetIP(State.Index) & " Disconnected.")
+                Log("User Disconnected", "IP: " & Socket.Lst.GetIP(State.Index), 0)
+                UserCount = UserCount - 1
+                FrmMain.UpdateUserCount()
+                Socket.Lst.Remove(State.Index)
+            End If
+        End SyncLock
     End Sub
 
     Private Sub Socket_onError(ByVal err As String, ByVal State As State) Handles Socket.onError
@@ -1055,8 +1061,7 @@ Module modMainServer
                         End If
                     Next A
                 Case Else
-
-
+                    Packets.SendTakeOffItemFail(State.Index, Assigned)
             End Select
         Else
             Packets.SendTakeOffItemFail(State.Index, TakeOffError.ErrorAssigning)
@@ -1118,16 +1123,18 @@ Module modMainServer
     Public Sub MonsterProcess()
         Dim Monster As New clsMonster
         Do
-            Dim Dictionary As IDictionaryEnumerator = ObjectList.GetEnumerator
-            Try
-                While Dictionary.MoveNext
-                    If Dictionary.Value.GetType Is Monster.GetType Then
-                        Monster = Dictionary.Value
-                        Monster.Process()
-                    End If
-                End While
-            Catch
-            End Try
+            SyncLock ObjectList
+                Dim Dictionary As IDictionaryEnumerator = ObjectList.GetEnumerator
+                Try
+                    While Dictionary.MoveNext
+                        If Dictionary.Value.GetType Is Monster.GetType Then
+                            Monster = Dictionary.Value
+                            Monster.Process()
+                        End If
+                    End While
+                Catch
+                End Try
+            End SyncLock
             Thread.Sleep(1000)
         Loop
     End Sub

@@ -203,3 +203,172 @@ Public Class NpcTests
         End Using
     End Sub
 End Class
+
+Public Class FightTests
+    Public Sub New()
+        GameHost.Start()
+    End Sub
+
+    <Fact>
+    Public Sub KillingAHenDropsOnceAndGivesExperienceOnce()
+        Place("Fighter", 5, 3)
+        Place("Looker", 5, 5)
+        Dim FighterId, LookerId As Integer
+        Using Fighter As Client = Enter("Fighter", FighterId), Looker As Client = Enter("Looker", LookerId)
+            Dim Field As modMap.Map = Maps("0")
+            Dim DropsBefore As Integer = Field.Drops.Count
+            GMCommands.SpawnMob("Hen", "1", 6, 3, "0")
+            Dim Died As Reply = Nothing
+            For Blow As Integer = 1 To 40
+                Fighter.Send(156, "", 5, 3, 2)
+                Fighter.Expect(160)
+                Dim Seen As Reply = Looker.Expect(161)
+                Assert.Equal(CLng(FighterId), Seen.Recog)
+                If Not Equals(Field.ObjectList("6/3/0"), Nothing) AndAlso CType(ObjectList(Field.ObjectList("6/3/0")), Object).GetType Is GetType(clsMonster) AndAlso CType(ObjectList(Field.ObjectList("6/3/0")), clsMonster).IsDead Then Exit For
+                If Not Field.ObjectList.Contains("6/3/0") Then Exit For
+            Next
+            Died = Looker.Expect(138)
+            Assert.Equal(3, Died.Param)
+            Dim Exp As Reply = Fighter.Expect(150)
+            Assert.Equal(150, Exp.Param)
+            Assert.Equal(2, Fighter.Expect(149).Param)
+            Dim Dropped As Reply = Looker.Expect(180)
+            Assert.Equal("HPotion", Dropped.Body)
+            Assert.Equal(DropsBefore + 1, Field.Drops.Count)
+            Dim Hero As clsPlayer = ObjectList(FighterId)
+            Assert.Equal(2, CInt(Hero.Level))
+            Assert.Equal(50L, Hero.Exp)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MonsterNextToAPlayerAttacksIt()
+        Place("Bait", 30, 3)
+        Dim Id As Integer
+        Using User As Client = Enter("Bait", Id)
+            GMCommands.SpawnMob("Hen", "1", 31, 3, "0")
+            Dim Hit As Reply = User.Expect(161)
+            Assert.Equal(3, Hit.Param)
+            Dim Struck As Reply = User.Expect(162)
+            Assert.Equal(1L, Struck.Recog)
+            Assert.StartsWith(Id & "/", Struck.Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MagicNeedsTheCastersOwnCell()
+        Place("Caster", 3, 8)
+        Place("Onlooker", 3, 9)
+        Dim CasterId, OnlookerId As Integer
+        Using Caster As Client = Enter("Caster", CasterId), Onlooker As Client = Enter("Onlooker", OnlookerId)
+            Caster.Send(166, "", 3, 8, 4)
+            Caster.Expect(160)
+            Assert.Equal(CLng(CasterId), Onlooker.Expect(161).Recog)
+            Caster.Send(166, "", 4, 8, 4)
+            Assert.Equal(159, Caster.Expect(159).Ident)
+        End Using
+    End Sub
+End Class
+
+Public Class ItemTests
+    Public Sub New()
+        GameHost.Start()
+    End Sub
+
+    Private Shared Function InBag(ByVal Player As clsPlayer, ByVal ItemID As Long) As clsPlayerItem
+        Return Player.BagItems.FirstOrDefault(Function(Item) Item IsNot Nothing AndAlso Item.ItemID = ItemID)
+    End Function
+
+    Private Shared Function Give(ByVal Player As clsPlayer, ByVal Name As String, ByVal User As Client) As Long
+        GMCommands.MakeItem(Name, "1", Player, "")
+        Return CLng(User.Expect(167).Body.Split("/"c)(39))
+    End Function
+
+    <Fact>
+    Public Sub WearTakeOffAndARefusedWearKeepsTheItem()
+        Place("Dresser", 20, 33)
+        Place("Admirer", 21, 33)
+        Dim DresserId, AdmirerId As Integer
+        Using Dresser As Client = Enter("Dresser", DresserId), Admirer As Client = Enter("Admirer", AdmirerId)
+            Dim Player As clsPlayer = ObjectList(DresserId)
+            Dim Sword As Long = Give(Player, "WoodenSword", Dresser)
+            Dim Helmet As Long = Give(Player, "IronHelmet", Dresser)
+            ' The looks the admirer got when the dresser came into view.
+            Assert.Equal("0/0/0/0", Admirer.Expect(178).Body)
+            Dresser.Send(174, "", Sword, EquipType.Weapon)
+            Assert.Equal(Sword, Dresser.Expect(169).Recog)
+            Assert.Equal("1/0/0/0", Admirer.Expect(178).Body)
+            ' The helmet needs level 10.
+            Dresser.Send(174, "", Helmet, EquipType.Helmet)
+            Assert.Equal(1L, Dresser.Expect(176).Recog)
+            Assert.Same(PlayerItemList(Helmet), InBag(Player, Helmet))
+            Dresser.Send(175, "", Sword)
+            Assert.Equal(Sword, Dresser.Expect(170).Recog)
+            Assert.Equal("0/0/0/0", Admirer.Expect(178).Body)
+            Dresser.Send(175, "", Sword)
+            Assert.Equal(177, Dresser.Expect(177).Ident)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DropAndPickUp()
+        Place("Dropper", 20, 36)
+        Place("Picker", 22, 36)
+        Dim DropperId, PickerId As Integer
+        Using Dropper As Client = Enter("Dropper", DropperId), Picker As Client = Enter("Picker", PickerId)
+            Dim Potion As Long = Give(ObjectList(DropperId), "HPotion", Dropper)
+            Dropper.Send(182, "", Potion)
+            Dim Dropped As Reply = Picker.Expect(180)
+            Assert.Equal(Potion, Dropped.Recog)
+            Dim Item As clsPlayerItem = PlayerItemList(Potion)
+            ' The picker steps onto the item's cell and picks it up.
+            CType(ObjectList(PickerId), clsPlayer).PositionMove(Item.X, Item.Y)
+            Picker.Send(184, "", Potion)
+            Assert.Equal("HPotion", Picker.Expect(167).Body.Split("/"c)(0))
+            Assert.Equal(Potion, Dropper.Expect(183).Recog)
+            Assert.NotNull(InBag(ObjectList(PickerId), Potion))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LevelUpCountsTheItemsStatsOnce()
+        Place("Lucky", 24, 30)
+        Dim Id As Integer
+        Using User As Client = Enter("Lucky", Id)
+            Dim Player As clsPlayer = ObjectList(Id)
+            Dim Sword As Long = Give(Player, "WoodenSword", User)
+            CType(PlayerItemList(Sword), clsPlayerItem).PlusLuck = 2
+            User.Send(174, "", Sword, EquipType.Weapon)
+            User.Expect(169)
+            Assert.Equal(2, CInt(Player.Luck))
+            Player.Level = 2
+            Player.LevelUp()
+            Assert.Equal(2, CInt(Player.Luck))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavedGoldPkPointsAndItemBonusesComeBack()
+        Place("Keeper", 26, 30, 0, 0, 500)
+        Dim Id As Integer
+        Using User As Client = Enter("Keeper", Id)
+            Dim Player As clsPlayer = ObjectList(Id)
+            Player.PKPoint = 150
+            Dim Sword As Long = Give(Player, "WoodenSword", User)
+            CType(PlayerItemList(Sword), clsPlayerItem).PlusHWeight = 3
+        End Using
+        WaitFor(Function() Not PlayerList.Contains("Keeper"))
+        Using User As New Client(17200)
+            User.Send(127, "aKeeper/Keeper/777/20051201/pw")
+            User.Expect(125)
+            User.Send(130)
+            Id = CInt(User.Expect(131).Recog)
+            Assert.Equal(500, User.Expect(133).Param)
+            User.Expect(128)
+            Dim Player As clsPlayer = ObjectList(Id)
+            Assert.Equal(150, Player.PKPoint)
+            Assert.Equal(500L, Player.Gold)
+            Assert.Equal(3S, Player.BagItems(0).PlusHWeight)
+        End Using
+    End Sub
+End Class
