@@ -1,6 +1,59 @@
 Option Explicit On
 
 Module Defaults
+    ' Screens, as ProcessGoSelChar (0) and ProcessGoGame (1) set them.
+    Public Const LOGO_SCREEN As Integer = 0
+    Public Const GAME_SCREEN As Integer = 1
+
+    ' Panel indexes into GUI: the number the code itself uses for a panel where it uses one
+    ' (GUI(1) login, GUI(2) map name, GUI(4) character creation, GUI(8) NPC dialog); the others
+    ' follow their image numbers upward.
+    Public Const HUD_BAR As Integer = 0
+    Public Const LOGIN_GUI As Integer = 1
+    Public Const HUD_BAR_PA As Integer = 2
+    Public Const LOADING_GCO_GUI As Integer = 4
+    Public Const MINIMAP_GUI As Integer = 6
+    Public Const NPC_DIALOG_GUI As Integer = 8
+    Public Const NPCLIST_GUI As Integer = 9
+    Public Const XPBAR_GEO_FILL_GUI As Integer = 10
+    Public Const HPMPBAR_GEO_FILL_GUI As Integer = 11
+    Public Const WHISPER_BOX_GUI As Integer = 12
+    Public Const SHOUT_BOX_GUI As Integer = 13
+    Public Const GROUP_BOX_GUI As Integer = 14
+    Public Const AVA_GUI As Integer = 15
+    Public Const PARTY_BOX_GUI As Integer = 16
+    Public Const ANIMATION_GUI As Integer = 17
+    Public Const SLIDER_INDICATOR_GUI As Integer = 18
+    Public Const CURSOR_IMAGE_GUI As Integer = 19
+    Public Const XPBAR_POST_PA As Integer = 20
+    Public Const HPMPBAR_POST_PA As Integer = 21
+    Public Const DIALOG_EXT_GUI As Integer = 22
+    Public Const BLANK_QUEST_HUD_GUI As Integer = 25
+    Public Const PUBLIC_CHAT_GUI As Integer = 26
+    Public Const FPS_GUI As Integer = 27
+
+    ' Button indexes into MenuButton: the quest buttons are the 8 to 13 that MirButtons sets up;
+    ' the others follow their image numbers upward around them.
+    Public Const PANEL_CLOSE_BUTTON As Integer = 0
+    Public Const PANEL_EXIT_BUTTON As Integer = 1
+    Public Const LARROW_BUTTON As Integer = 2
+    Public Const RARROW_BUTTON As Integer = 3
+    Public Const GURU_BUTTON As Integer = 4
+    Public Const BANK_BUTTON As Integer = 5
+    Public Const WARRIOR_BUTTON As Integer = 6
+    Public Const MAIL_BUTTON As Integer = 7
+    Public Const QUICKPLAY_BUTTON As Integer = 8
+    Public Const NEXT_QUEST_BUTTON As Integer = 9
+    Public Const PREVIOUS_QUEST_BUTTON As Integer = 10
+    Public Const QUEST_ACCEPT_1_BUTTON As Integer = 11
+    Public Const QUEST_ACCEPT_2_BUTTON As Integer = 12
+    Public Const QUEST_COMPLETE_OK_BUTTON As Integer = 13
+    Public Const STAR_BUTTON As Integer = 14
+    Public Const LOGIN_BUTTON As Integer = 15
+    Public Const NEXT_SCREEN_BUTTON As Integer = 16
+    Public Const PLAY_BUTTON As Integer = 17
+    Public Const CREATE_BUTTON As Integer = 18
+
     ''' <summary>
     ''' Resets player, screen and panel state to start-up values. The order matters: several panels
     ''' and buttons take their position from a panel set earlier (HUD_BAR, LOADING_GCO_GUI,

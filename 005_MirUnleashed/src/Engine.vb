@@ -105,6 +105,16 @@ Module Engine
         Terminate()
     End Sub
     ''' <summary>
+    ''' Runs once the game loop ends: releases the connection, the sound device and the Direct3D
+    ''' device, then ends the program.
+    ''' </summary>
+    Public Sub Terminate()
+        Socket.Disconnect()
+        If DS IsNot Nothing Then DS.Dispose()
+        If D3D IsNot Nothing Then D3D.Dispose()
+        Application.Exit()
+    End Sub
+    ''' <summary>
     ''' Each tooltip helper writes one line into the first empty slot of TextOverlayText, from 0 to
     ''' 6. TextOverlayText must be cleared to "" before a tooltip is built, and the order of calls
     ''' decides the order of lines. Once all seven slots are full, further lines are dropped, and

@@ -115,7 +115,8 @@ Module LoadTextures
     ''' </summary>
     Function LoadTextureFromFile(ByVal Filename As String, ByVal ImageNumber As Long, ByVal LibraryType As Integer, ByVal ObjectsExtra As Integer, Optional ByVal ReturnDimensions As Boolean = False) As Microsoft.DirectX.Direct3D.Texture
         ' Every later path comparison expects this exact prefix, so Filename must be a bare name
-        ' inside the Data folder.
+        ' inside the Data folder. Its base name is taken with "\" read as "/", so that it is the
+        ' library's own name where "/" is the separator too.
         Filename = My.Application.Info.DirectoryPath & "\Data\" & Filename
         ' This must run before the split below, because it puts the wanted index text into
         ' Library.LibraryDetails.
@@ -175,12 +176,12 @@ Module LoadTextures
         ' Tiles (1) keep their first split array for the rest of the run, and later calls reuse it
         ' without splitting. Each of those types must therefore always name the same file, or it
         ' reads the first file's entries.
-        If CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename) And _
+        If CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) And _
         Not (LibraryType = 19 And WeaponLoaded = True) And _
         Not (LibraryType = 7 And HumLoaded = True) And _
         Not (LibraryType = 1 And TilesLoaded = True) Then
             Details = Split(Library.LibraryDetails, vbCrLf)
-            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename)
+            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/"))
             If WeaponLoaded = False And LibraryType = 19 Then
                 WeaponDetails = Details
                 WeaponLoaded = True
@@ -191,15 +192,15 @@ Module LoadTextures
                 TilesDetails = Details
                 TilesLoaded = True
             End If
-        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename) And LibraryType = 19 And WeaponLoaded = True Then
+        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) And LibraryType = 19 And WeaponLoaded = True Then
             Details = WeaponDetails
-            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename)
-        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename) And LibraryType = 7 And HumLoaded = True Then
+            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/"))
+        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) And LibraryType = 7 And HumLoaded = True Then
             Details = HumDetails
-            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename)
-        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename) And LibraryType = 1 And TilesLoaded = True Then
+            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/"))
+        ElseIf CurrentDetailsName <> System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) And LibraryType = 1 And TilesLoaded = True Then
             Details = TilesDetails
-            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename)
+            CurrentDetailsName = System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/"))
         End If
 
         ' ImageNumber must not pass the last line of the index, or this throws
@@ -377,10 +378,10 @@ Module LoadTextures
             ' Type 0 is the only slot that reloads when the file name changes, and it holds one
             ' index at a time.
             Case 0 'Library
-                If Library.CurrentLibraryName <> System.IO.Path.GetFileNameWithoutExtension(Filename) Then
+                If Library.CurrentLibraryName <> System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) Then
                     ' The .gix path uses only the base name of Filename and the Data folder.
                     ' FileMode.Open throws FileNotFoundException when the index file is missing.
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ' CInt throws OverflowException for index files over Integer.MaxValue bytes.
                     ' The buffer is one byte longer than the file, so the decoded text ends with a
                     ' NUL character.
@@ -390,11 +391,11 @@ Module LoadTextures
                     ' ASCII decoding turns any byte above 127 into "?", so index files must be
                     ' plain ASCII.
                     Library.LibraryDetails = System.Text.Encoding.ASCII.GetString(LibraryDetailsByte)
-                    Library.CurrentLibraryName = System.IO.Path.GetFileNameWithoutExtension(Filename)
+                    Library.CurrentLibraryName = System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/"))
                 End If
             Case 1 'Tiles
                 If libTiles.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -405,7 +406,7 @@ Module LoadTextures
                 End If
             Case 2 'Small Tiles
                 If libSmTiles.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -420,7 +421,7 @@ Module LoadTextures
                 Select Case ObjectsExtra
                     Case 0
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -431,7 +432,7 @@ Module LoadTextures
                         End If
                     Case 1
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -442,7 +443,7 @@ Module LoadTextures
                         End If
                     Case 2
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -453,7 +454,7 @@ Module LoadTextures
                         End If
                     Case 3
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -464,7 +465,7 @@ Module LoadTextures
                         End If
                     Case 4
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -475,7 +476,7 @@ Module LoadTextures
                         End If
                     Case 5
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -486,7 +487,7 @@ Module LoadTextures
                         End If
                     Case 6
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -497,7 +498,7 @@ Module LoadTextures
                         End If
                     Case 7
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -508,7 +509,7 @@ Module LoadTextures
                         End If
                     Case 8
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -519,7 +520,7 @@ Module LoadTextures
                         End If
                     Case 9
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                            LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                             ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                             LibraryDetailsStream.Close()
@@ -531,7 +532,7 @@ Module LoadTextures
                 End Select
             Case 4 'Background
                 If libBackground.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -545,7 +546,7 @@ Module LoadTextures
                 ' ObjectsExtra must be 0 to 5 here, 0 to 29 for monsters and 0 or 1 for magic, or
                 ' the array access throws IndexOutOfRangeException.
                 If libCharSel(ObjectsExtra).LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -556,7 +557,7 @@ Module LoadTextures
                 End If
             Case 6 'Buttons0
                 If libButtons0.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -567,7 +568,7 @@ Module LoadTextures
                 End If
             Case 7 'Hum
                 If libHum.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -578,7 +579,7 @@ Module LoadTextures
                 End If
             Case 8 'GUI
                 If libGUI.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -589,7 +590,7 @@ Module LoadTextures
                 End If
             Case 9 'Buttons1
                 If libButtons1.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -600,7 +601,7 @@ Module LoadTextures
                 End If
             Case 10 'HumEffect
                 If libHumEffect.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -611,7 +612,7 @@ Module LoadTextures
                 End If
             Case 11 'NPC
                 If libNPC.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -622,7 +623,7 @@ Module LoadTextures
                 End If
             Case 12 'Mon
                 If libMon(ObjectsExtra).LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -633,7 +634,7 @@ Module LoadTextures
                 End If
             Case 13 'Magic
                 If libMagic(ObjectsExtra).LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -644,7 +645,7 @@ Module LoadTextures
                 End If
             Case 14 'Items
                 If libItems.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -655,7 +656,7 @@ Module LoadTextures
                 End If
             Case 15 'StateItems
                 If libStateItems.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -666,7 +667,7 @@ Module LoadTextures
                 End If
             Case 16 'Buttons2
                 If libButtons2.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -677,7 +678,7 @@ Module LoadTextures
                 End If
             Case 17 'FloorItems
                 If libFloorItems.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -688,7 +689,7 @@ Module LoadTextures
                 End If
             Case 18 'Buttons3
                 If libButtons3.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -699,7 +700,7 @@ Module LoadTextures
                 End If
             Case 19 'Weapon
                 If libWeapon.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()
@@ -710,7 +711,7 @@ Module LoadTextures
                 End If
             Case 20 'Minimap
                 If libMinimap.LibraryDetails = "" Then
-                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename) & ".gix", IO.FileMode.Open)
+                    LibraryDetailsStream = New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Data\" & System.IO.Path.GetFileNameWithoutExtension(Filename.Replace("\", "/")) & ".gix", IO.FileMode.Open)
                     ReDim LibraryDetailsByte(CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Read(LibraryDetailsByte, 0, CInt(LibraryDetailsStream.Length))
                     LibraryDetailsStream.Close()

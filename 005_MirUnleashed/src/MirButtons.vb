@@ -66,10 +66,12 @@ Module MirButtons
         If SkipSound = False Then PlaySound("103.wav")
 
         Select Case Index
-            Case 0 'Create Account
+            Case 0 'Create Account, or in password mode Change Password
                 ' AccountInput(1) must equal AccountInput(2) before anything is sent. The
                 ' arguments are passed in a different order from the input indices.
-                If AccountInput(1) = AccountInput(2) Then
+                If ChangePasswordMode Then
+                    ChangePassword(AccountInput(0), AccountInput(1), AccountInput(2))
+                ElseIf AccountInput(1) = AccountInput(2) Then
                     CreateAccount(AccountInput(0), AccountInput(1), AccountInput(3), AccountInput(8), AccountInput(6), AccountInput(7), AccountInput(5), AccountInput(4))
                 Else
                     ' Show password mismatch

@@ -1526,14 +1526,18 @@ Module MirInput
             LoginSelText = 1
             If MouseButtonDown = True Then
                 ChangeBackMode = True
-                ChangeBackLink = 2
+                ChangeBackLink = GameScreens.NewAccount
+                ChangePasswordMode = False
             End If
         End If
+        ' The change-password screen is the account form in password mode: fields 0, 1 and 2 take
+        ' the login, the old and the new password.
         If X >= 150 And Y >= 531 And X <= 260 And Y <= 543 Then
             LoginSelText = 2
             If MouseButtonDown = True Then
                 ChangeBackMode = True
-                ChangeBackLink = 3
+                ChangeBackLink = GameScreens.ChangePassword
+                ChangePasswordMode = True
             End If
         End If
         If X >= 736 And Y >= 531 And X <= 776 And Y <= 543 Then

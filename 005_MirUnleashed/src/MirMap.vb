@@ -215,4 +215,30 @@ Module MirMap
             Next TY
         Next TX
     End Sub
+
+    ''' <summary>
+    ''' Draws the objects (walls, trees, houses) of one row inside the sprite batch the caller has
+    ''' open, across the same columns as DrawTiles. Object N of set S is image N of the library
+    ''' "Objects" & S, loaded once as library type 3; an object stands on its cell, so its picture
+    ''' rises from the cell's lower edge.
+    ''' </summary>
+    Public Sub DrawObjects(ByVal Row As Long, ByVal BaseX As Single, ByVal BaseY As Single)
+        If Row < 0 Or Row >= Map.Height Then Exit Sub
+        Dim BaseScreenX As Integer
+        Dim BaseScreenY As Integer
+        For TX As Integer = Math.Max(0, CInt(BaseX) - 10) To Math.Min(Map.Width - 1, CInt(BaseX) + 9)
+            Dim Cell As TileType = Tile(TX, CInt(Row))
+            If Cell.TileObjectExist Then
+                If ObjectTextureLoaded(Cell.TileObject, Cell.TileObjectSet) = False Then
+                    ObjectTextureLoaded(Cell.TileObject, Cell.TileObjectSet) = True
+                    ObjectTexture(Cell.TileObject, Cell.TileObjectSet) = LoadTextures.LoadTextureFromFile("Objects" & Cell.TileObjectSet & ".gil", Cell.TileObject, 3, Cell.TileObjectSet, True)
+                End If
+                If ObjectTexture(Cell.TileObject, Cell.TileObjectSet) IsNot Nothing Then
+                    BaseScreenY = CInt(ScreenHeight / 2 + (32 * (Row - BaseY)) - 68 - 18 + 10) + 32 - ObjectTextureHeight(Cell.TileObject, Cell.TileObjectSet)
+                    BaseScreenX = CInt(ScreenWidth / 2 + (48 * (TX - BaseX)) - 32)
+                    GameSprite.Draw(ObjectTexture(Cell.TileObject, Cell.TileObjectSet), Rectangle.Empty, New Vector3(0, 0, 0), New Vector3(BaseScreenX, BaseScreenY, 0), Color.White)
+                End If
+            End If
+        Next TX
+    End Sub
 End Module

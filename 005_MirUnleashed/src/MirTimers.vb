@@ -2,11 +2,11 @@ Module MirTimers
     Public Sub CheckTimers()
         ' Interval is in milliseconds and Date.Now.Ticks counts 100 ns units, so multiplying by
         ' 10000 converts it. For example, an interval of 30 becomes 300000 ticks.
-        If GammaTimer.LastTick + (GammaTimer.Interval * 10000) < Date.Now.Ticks And GammaTimer.Enabled And Screen = Modenums.Screen.ViewPort Then
+        If GammaTimer.LastTick + (GammaTimer.Interval * 10000) < Date.Now.Ticks And GammaTimer.Enabled And Screen = LOGO_SCREEN Then
             GammaTimer.LastTick = Date.Now.Ticks
             GammaTimers()
         End If
-        If CharSelTimer.LastTick + (CharSelTimer.Interval * 10000) < Date.Now.Ticks And CharSelTimer.Enabled And Screen = Modenums.Screen.ViewPort And Background = 1 Then
+        If CharSelTimer.LastTick + (CharSelTimer.Interval * 10000) < Date.Now.Ticks And CharSelTimer.Enabled And Screen = LOGO_SCREEN And Background = 1 Then
             CharSelTimer.LastTick = Date.Now.Ticks
             CharSelScreen()
         End If
@@ -53,7 +53,7 @@ Module MirTimers
 
     Public Sub CharSelScreen()
         'Char New Image Blink
-        If Screen = Modenums.Screen.ViewPort And Background = 1 Then
+        If Screen = LOGO_SCREEN And Background = 1 Then
             If CharNewShow1 And CharNewStone1 = False Then
                 ' Frames 0 to 14 advance every second call because of the interval toggle, and 15
                 ' wraps to 0. From 0, frame 15 is reached after 30 calls. Frames above 15 advance

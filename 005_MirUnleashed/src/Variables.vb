@@ -197,6 +197,10 @@ Module Variables
     Public LoginSelText As Integer
 
     Public ChangeBackLink As Integer
+    ''' <summary>
+    ''' True while the account form serves as the change-password screen.
+    ''' </summary>
+    Public ChangePasswordMode As Boolean
     Public ChangeBackMode As Boolean
     Public ChangeBackBlend As Single
 

@@ -3,6 +3,17 @@
 ''' player.
 ''' </summary>
 Public Class clsPlayer
+    ''' <summary>
+    ''' The action under way, with the values of PlayerActionType.
+    ''' </summary>
+    Public Enum PlayerActionState
+        Standing = Modenums.PlayerActionType.Stand
+        Moving = Modenums.PlayerActionType.Move
+        Attacking = Modenums.PlayerActionType.Attack
+        Stunned = Modenums.PlayerActionType.Stun
+        Dying = Modenums.PlayerActionType.Die
+        Casting = Modenums.PlayerActionType.Cast
+    End Enum
     Public GhostForm As Boolean
     Public Username As String
     Public Password As String
@@ -186,6 +197,10 @@ Public Class clsPlayer
     ''' Changes to the copy do not reach the array unless it is written back.
     ''' </summary>
     Public Structure ItemType
+        ''' <summary>
+        ''' The weapon's slot in EquipItem, as the servers number the equipment slots.
+        ''' </summary>
+        Public Const Weapon As Integer = 12
         Public Exist As Boolean
         Public Special As Boolean
         Public Type As Integer

@@ -12,7 +12,7 @@ Module modSettings
 
         Public Sub New()
             If System.IO.File.Exists(ConfigFile) = False Then
-                ShowMessage(0, "Configuration file not found.")
+                ShowMessage("Configuration file not found.", MessageStyle.OkOnly)
                 Exit Sub
             End If
 
