@@ -1107,7 +1107,7 @@ Module modMonster
         Dim Found As Boolean = False
 
         ' New ids are 40000 + MonsterList.Count, so they run 40000, 40001 and so on while nothing
-        ' is removed from MonsterList, clear of the players' socket slots and the NPCs' 30000 up
+        ' is removed from MonsterList, clear of the players' socket slots and the NPCs' 9000 up
         ' in ObjectList. A monster that already has an id keeps it and is not added again.
         If tMonster.MobId = -1 Then tMonster.MobId = 40000 + MonsterList.Count
         If Not ObjectList.Contains(tMonster.MobId) Then

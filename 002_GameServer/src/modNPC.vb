@@ -26,10 +26,10 @@ Module modNpc
                 ' Trim removes surrounding spaces before the text is converted to the Boolean
                 ' Tax field.
                 .Tax = Trim(SqlRead("Tax"))
-                ' Ids are taken from NpcList.Count before the add, so NPCs get 30000, 30001, ... in
+                ' Ids are taken from NpcList.Count before the add, so NPCs get 9000, 9001, ... in
                 ' reader order: ObjectList keys players by their socket slot from 0 up, and
-                ' monsters from 40000 up.
-                .NpcId = 30000 + NpcList.Count
+                ' monsters from 40000 up; the client keeps NPC ids up to 10000.
+                .NpcId = 9000 + NpcList.Count
             End With
 
             ' If ObjectList already holds this id, the NPC is not registered and NpcList does

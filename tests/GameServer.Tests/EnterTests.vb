@@ -54,7 +54,7 @@ Public Class EnterGameTests
             Do Until Appear.Param = 2
                 Appear = User.Expect(146)
             Loop
-            Assert.Equal("30000/Guide/0/12/12/1", Appear.Body)
+            Assert.Equal("9000/Guide/0/12/12/1", Appear.Body)
         End Using
     End Sub
 

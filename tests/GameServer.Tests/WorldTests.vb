@@ -152,16 +152,16 @@ Public Class NpcTests
         Place("Visitor", 12, 14)
         Dim Id As Integer
         Using User As Client = Enter("Visitor", Id)
-            User.Send(154, "", 30000)
+            User.Send(154, "", 9000)
             Dim Say As Reply = User.Expect(152)
-            Assert.Equal(30000L, Say.Recog)
+            Assert.Equal(9000L, Say.Recog)
             Assert.StartsWith("Hello Visitor.", Say.Body)
             ' Level 1 warrior: the #IF passes, its #ACT gives a potion, its #SAY follows.
-            User.Send(155, "@potion", 30000)
+            User.Send(155, "@potion", 9000)
             Assert.StartsWith("HPotion/", User.Expect(167).Body)
             Assert.Equal("Take this potion, warrior.", User.Expect(152).Body)
-            User.Send(155, "@exit", 30000)
-            Assert.Equal(30000L, User.Expect(153).Recog)
+            User.Send(155, "@exit", 9000)
+            Assert.Equal(9000L, User.Expect(153).Recog)
         End Using
     End Sub
 
@@ -170,17 +170,17 @@ Public Class NpcTests
         Place("Pauper", 12, 15, 1, 1, 5)
         Dim Id As Integer
         Using User As Client = Enter("Pauper", Id)
-            User.Send(155, "@potion", 30000)
+            User.Send(155, "@potion", 9000)
             Assert.Equal("Potions are for warriors.", User.Expect(152).Body)
-            User.Send(155, "@wealth", 30000)
+            User.Send(155, "@wealth", 9000)
             Assert.StartsWith("Candle/", User.Expect(167).Body)
             Assert.Equal("You are poor: take a candle.", User.Expect(152).Body)
-            User.Send(155, "@candle", 30000)
+            User.Send(155, "@candle", 9000)
             Assert.Equal(171, User.Expect(171).Ident)
             Assert.Equal("Thank you for the candle, lady.", User.Expect(152).Body)
-            User.Send(155, "@outlaw", 30000)
+            User.Send(155, "@outlaw", 9000)
             Assert.Equal("You are a good citizen.", User.Expect(152).Body)
-            User.Send(155, "@luck", 30000)
+            User.Send(155, "@luck", 9000)
             Assert.Equal("Not today.", User.Expect(152).Body)
         End Using
     End Sub
@@ -190,14 +190,14 @@ Public Class NpcTests
         Place("Tripper", 13, 12)
         Dim Id As Integer
         Using User As Client = Enter("Tripper", Id)
-            User.Send(155, "@trip", 30000)
+            User.Send(155, "@trip", 9000)
             Dim Trip As Reply = User.Expect(185)
             Assert.Equal(20, Trip.Param)
             Dim Before As Integer = MonsterList.Count
-            User.Send(155, "@hen", 30000)
+            User.Send(155, "@hen", 9000)
             WaitFor(Function() MonsterList.Count = Before + 1)
             Assert.Equal(Before + 1, MonsterList.Count)
-            User.Send(155, "@shout", 30000)
+            User.Send(155, "@shout", 9000)
             Assert.Equal("(!)Guide: Hear ye", User.Expect(134).Body)
             Assert.Equal("(*)[Guide] Hear all", User.Expect(134).Body)
         End Using
