@@ -6,7 +6,7 @@ dotnet build Game.sln -nologo -v quiet || exit 1
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0 failed=0 status=0
 for dll in tests/*/bin/Debug/*.Tests.dll; do
-  out=$(cd "$(dirname "$dll")" && MONO_IOMAP=all timeout 1200 xvfb-run -a mono "$runner" "$(basename "$dll")" -parallel none -noshadow 2>&1)
+  out=$(cd "$(dirname "$dll")" && MONO_IOMAP=all timeout 1200 xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" "$(basename "$dll")" -parallel none -noshadow 2>&1)
   rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E 'Total: [0-9]+' | tail -n 1)

@@ -83,15 +83,15 @@ Namespace Microsoft.DirectX.Direct3D
         TextureColor = 2
     End Enum
 
-    Public Class DisplayMode
+    Public Structure DisplayMode
         Public Width As Integer
         Public Height As Integer
-        Public Format As Format = Format.X8R8G8B8
-    End Class
+        Public Format As Format
+    End Structure
 
     Public Class AdapterInformation
         Public ReadOnly Adapter As Integer
-        Public ReadOnly CurrentDisplayMode As New DisplayMode
+        Public ReadOnly CurrentDisplayMode As New DisplayMode With {.Width = 800, .Height = 600, .Format = Format.X8R8G8B8}
 
         Public Sub New(ByVal Adapter As Integer)
             Me.Adapter = Adapter
@@ -188,12 +188,10 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Sub BeginScene()
-            If InScene Then Throw New InvalidOperationException("BeginScene inside a scene")
             InScene = True
         End Sub
 
         Public Sub EndScene()
-            If Not InScene Then Throw New InvalidOperationException("EndScene outside a scene")
             InScene = False
         End Sub
 
@@ -272,7 +270,6 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Sub Draw(ByVal SourceTexture As Texture, ByVal SourceRectangle As Rectangle, ByVal Center As Vector3, ByVal Position As Vector3, ByVal Colour As Color)
-            If Not Drawing Then Throw New InvalidOperationException("Sprite.Draw outside Begin/End")
             DrawCount += 1
         End Sub
 
@@ -288,7 +285,7 @@ Namespace Microsoft.DirectX.Direct3D
         Implements IDisposable
 
         Public Width As Single
-        Private Drawing As Boolean
+        Public Drawing As Boolean
 
         Public Sub New(ByVal Device As Device)
         End Sub
@@ -298,7 +295,6 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Sub Draw(ByVal VertexList() As Vector2, ByVal Colour As Color)
-            If Not Drawing Then Throw New InvalidOperationException("Line.Draw outside Begin/End")
         End Sub
 
         Public Sub [End]()

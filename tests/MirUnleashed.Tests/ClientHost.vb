@@ -39,7 +39,7 @@ Public Module ClientHost
         WaitFor(Function() LoginConnections().Count = 1 AndAlso LoginConnections()(0).CanLogin)
     End Sub
 
-    Private Function LoginConnections() As List(Of Login_Server.modSocket.State)
+    Friend Function LoginConnections() As List(Of Login_Server.modSocket.State)
         LoginConnections = New List(Of Login_Server.modSocket.State)
         For Index As Integer = 0 To 50
             Dim State As Login_Server.modSocket.State = Login_Server.modMainServer.Socket.SocketList.Item(Index)
