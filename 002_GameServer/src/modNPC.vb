@@ -467,7 +467,9 @@ Skip:
                     If BooleanValue = True Then
 
                         Dim tmpmsg As String = FormatSay(NpcCode.NpcSub(X).NpcSay, Index)
-                        Packets.SendNpcData(Index, NpcId, tmpmsg)
+                        ' A sub without say text (a plain close) leaves the dialog as its actions
+                        ' left it.
+                        If tmpmsg <> "" Then Packets.SendNpcData(Index, NpcId, tmpmsg)
 
                     Else
 ElseSay:
@@ -632,7 +634,7 @@ ElseSay:
 
         Private Function FormatSay(ByVal Say As String, ByVal Index As Integer) As String
 
-            ' A sub without say text sends an empty message.
+            ' A sub without say text gives an empty message.
             If Say Is Nothing Then Return ""
 
             Dim player As clsPlayer = ObjectList.Item(Index)

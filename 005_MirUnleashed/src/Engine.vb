@@ -872,7 +872,7 @@ Module Engine
             FogLoaded(2) = True
         End If
         'Player & Mob Light Types
-        For K = 0 To 10000
+        For K = 0 To UBound(LightExist)
             If LightExist(K) Then
                 If LightType(K) = 1 Then
                     ' Large light at a fixed map tile. The long constant tail moves the 1600x1200
@@ -1183,9 +1183,9 @@ Module Engine
             ElseIf Actor.Character1.Name <> "" And CharNewSelect = 1 Then
                 CharNewStone1 = True
             End If
-            If Actor.Character1.Name = "" Then
+            If Actor.Character2.Name = "" Then
                 CharNewShow2 = False
-            ElseIf Actor.Character1.Name <> "" And CharNewSelect = 0 Then
+            ElseIf Actor.Character2.Name <> "" And CharNewSelect = 0 Then
                 CharNewStone2 = True
             End If
         End If

@@ -103,10 +103,10 @@ Module MirMagic
             Magic(Index).CordX = Player(PlayerGameIndex(Magic(Index).FollowPlayerID)).CordX
             Magic(Index).CordY = Player(PlayerGameIndex(Magic(Index).FollowPlayerID)).CordY
         ElseIf Magic(Index).FollowMob = True Then
-            Magic(Index).X = Mob(MobGameIndex(Magic(Index).FollowPlayerID)).X
-            Magic(Index).Y = Mob(MobGameIndex(Magic(Index).FollowPlayerID)).Y
-            Magic(Index).CordX = Mob(MobGameIndex(Magic(Index).FollowPlayerID)).CordX
-            Magic(Index).CordY = Mob(MobGameIndex(Magic(Index).FollowPlayerID)).CordY
+            Magic(Index).X = Mob(MobGameIndex(Magic(Index).FollowMobID)).X
+            Magic(Index).Y = Mob(MobGameIndex(Magic(Index).FollowMobID)).Y
+            Magic(Index).CordX = Mob(MobGameIndex(Magic(Index).FollowMobID)).CordX
+            Magic(Index).CordY = Mob(MobGameIndex(Magic(Index).FollowMobID)).CordY
         End If
 
         ' For example, StartFrame 1191 with Animation 5 draws frame 1196.

@@ -241,4 +241,27 @@ Module MirMap
             End If
         Next TX
     End Sub
+
+    ''' <summary>
+    ''' Forgets the map the actor leaves (a new map, 131, or a teleport to another map, 185): its
+    ''' tiles and collisions, the players, monsters, NPCs and floor items on it and their lights.
+    ''' The actor's own light stays.
+    ''' </summary>
+    Public Sub ClearMap()
+        Array.Clear(Tile, 0, Tile.Length)
+        For I As Integer = 0 To 1000
+            Player(I).Exist = False
+            Mob(I).Exist = False
+            NPC(I).Exist = False
+            FloorItem(I).Exist = False
+            If LightExist(I) And LightType(I) >= 3 And LightType(I) <= 5 Then
+                LightExist(I) = False
+                LightTotal -= 1
+            End If
+        Next
+        TotalPlayer = 0
+        TotalMob = 0
+        TotalNPC = 0
+        TotalFloorItems = 0
+    End Sub
 End Module

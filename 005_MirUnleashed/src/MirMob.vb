@@ -230,7 +230,8 @@ Module MirMob
                 ' before this call.
                 AddTilePlayerCollsion(Mob(I).X, Mob(I).Y)
                 Call MobSound(1, I)
-                If MobHasLight = 1 Then Mob(I).LightIndex = AddLight(5, CordX, CordY, I)
+                ' Lights of units are found through the server id; a mob without one holds -1.
+                Mob(I).LightIndex = If(MobHasLight = 1, CInt(AddLight(5, CordX, CordY, MobServerID)), -1)
 
                 Call AddChat("Mob Added, " & I, Modenums.ChatColours.Green, -1)
                 Exit Sub
@@ -246,6 +247,7 @@ Module MirMob
         Call AddChat("Mob Removed, " & MobID, Modenums.ChatColours.Green, -1)
         Call RemoveTilePlayerCollsion(Mob(MobGameIndex(MobID)).X, Mob(MobGameIndex(MobID)).Y)
         TotalMob = TotalMob - 1
+        If Mob(MobGameIndex(MobID)).LightIndex >= 0 Then Engine.RemoveLight(Mob(MobGameIndex(MobID)).LightIndex)
         Mob(MobGameIndex(MobID)).Exist = False
     End Sub
 

@@ -23,7 +23,7 @@ Module MirNPC
                 TotalNPC = TotalNPC + 1
                 LinkServerID(count, NPCServerID, 3)
                 ' Every NPC gets a light, which RemoveNPC removes again.
-                NPC(count).LightIndex = AddLight(4, CordX, CordY, count)
+                NPC(count).LightIndex = AddLight(4, CordX, CordY, NPCServerID)
                 Call AddChat("NPC Added, " & count, Modenums.ChatColours.Green, -1)
                 ' RemoveNPC releases the tile at CordX, CordY, so those must not change while the
                 ' NPC exists.

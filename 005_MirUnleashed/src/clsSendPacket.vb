@@ -99,8 +99,8 @@ Public Class clsSendPacket
 
     Public Sub SendCast(ByVal FNumber As Byte)
         InputDirection()
-        ProcessPlayerAction(PlayerActionType.Cast, 0, TempPlayerDirection, 0, Actor.X, Actor.Y, True)
-        Packet = EDCode.MakeOutPacket(EDCode.MakeHeader(143, TempPlayerDirection))
+        ProcessPlayerAction(PlayerActionType.Cast, Actor.PlayerID, TempPlayerDirection, 0, Actor.X, Actor.Y, True)
+        Packet = EDCode.MakeOutPacket(EDCode.MakeHeader(wIdent:=166, nRecog:=Actor.X, wParam:=Actor.Y, wTag:=TempPlayerDirection))
         Socket.SendData(Packet)
     End Sub
 

@@ -532,6 +532,7 @@ Module modClient
         head = EDCode.DecodePacketHeader(Packet)
         body = EDCode.DecodePacketBody(Packet)
 
+        ClearMap()
         Actor.PlayerID = head.nRecog
         Actor.X = head.wParam
         Actor.Y = head.wTag
@@ -798,7 +799,11 @@ Module modClient
         End Select
     End Sub
 
+    ''' <summary>
+    ''' The refused step's header holds the cell and direction the server keeps, as a refused turn's.
+    ''' </summary>
     Public Sub ProcessMoveFail(ByVal Packet As String)
+        ProcessTurnFail(Packet)
     End Sub
 
     Public Sub ProcessTurn(ByVal Packet As String)
@@ -812,12 +817,14 @@ Module modClient
                 PlayerID = head.nRecog
                 Dir = head.wTag
                 If PlayerID = Actor.PlayerID Then Return
+                Player(PlayerGameIndex(PlayerID)).Dir = Dir
             Case 2 'Aople
             Case 3 'Mob
                 Dim PlayerID As Long
                 Dim Dir As Byte
                 PlayerID = head.nRecog
                 Dir = head.wTag
+                Mob(MobGameIndex(PlayerID)).Direction = Dir
         End Select
     End Sub
 
@@ -1568,20 +1575,27 @@ Module modClient
         Shape = bodyarray(1)
         Hair = bodyarray(2)
         Reved = Trim(bodyarray(3))
-        If PlayerID = Actor.PlayerID Then Beep()
-
-        Player(PlayerGameIndex(PlayerID)).EquipItem(11).Shape = weaponShape
-        If weaponShape <> 0 Then
-            Player(PlayerGameIndex(PlayerID)).EquipItem(11).Exist = True
-        Else
-            Player(PlayerGameIndex(PlayerID)).EquipItem(11).Exist = False
+        ' Field 0 is the weapon's look (slot 12), field 1 the clothing's (slot 11).
+        If PlayerID = Actor.PlayerID Then
+            Actor.EquipItem(12).Shape = weaponShape
+            Actor.EquipItem(11).Shape = Shape
+            Actor.Hair = Hair
+            Exit Sub
         End If
+        If Not Player(PlayerGameIndex(PlayerID)).Exist Then Exit Sub
 
-        Player(PlayerGameIndex(PlayerID)).EquipItem(12).Shape = Shape
-        If Shape <> 0 Then
+        Player(PlayerGameIndex(PlayerID)).EquipItem(12).Shape = weaponShape
+        If weaponShape <> 0 Then
             Player(PlayerGameIndex(PlayerID)).EquipItem(12).Exist = True
         Else
             Player(PlayerGameIndex(PlayerID)).EquipItem(12).Exist = False
+        End If
+
+        Player(PlayerGameIndex(PlayerID)).EquipItem(11).Shape = Shape
+        If Shape <> 0 Then
+            Player(PlayerGameIndex(PlayerID)).EquipItem(11).Exist = True
+        Else
+            Player(PlayerGameIndex(PlayerID)).EquipItem(11).Exist = False
         End If
 
         Player(PlayerGameIndex(PlayerID)).Hair = Hair
@@ -1605,8 +1619,8 @@ Module modClient
         PlayerID = bodyarray(Pos) : Pos += 1
         Flag = bodyarray(Pos) : Pos += 1
         HP = bodyarray(Pos) : Pos += 1
-        MaxHP = bodyarray(Pos) : Pos += 1
         MP = bodyarray(Pos) : Pos += 1
+        MaxHP = bodyarray(Pos) : Pos += 1
         MaxMP = bodyarray(Pos) : Pos += 1
         Poison = bodyarray(Pos)
 
@@ -1631,6 +1645,7 @@ Module modClient
                 Actor.CordY = Actor.Y
                 AddTilePlayerCollsion(Actor.X, Actor.Y)
             Else
+                ClearMap()
                 Actor.X = head.wParam
                 Actor.Y = head.wTag
                 Actor.CordX = Actor.X

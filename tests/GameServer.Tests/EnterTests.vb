@@ -136,7 +136,7 @@ Public Class GameFormTests
             WaitFor(Function() Window.lstPlayers.Items.Contains("Closer1"))
             LastID += 5
             Window.GetType().GetMethod("Form1_FormClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window, New Object() {Window, New FormClosingEventArgs(CloseReason.UserClosing, False)})
-            Dim Shout As Reply = User.Expect(134)
+            Dim Shout As Reply = Said(User)
             Assert.Equal("(*)[] ##### Server Shutting Down ##### [](*)", Shout.Body)
             Assert.True(User.IsClosed())
             Assert.Empty(Window.lstPlayers.Items)

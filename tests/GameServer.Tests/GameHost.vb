@@ -44,6 +44,15 @@ Public Module GameHost
     End Sub
 
     ''' <summary>
+    ''' The next chat line, past the shouts the monsters' wandering sends to everyone.
+    ''' </summary>
+    Public Function Said(ByVal User As Client) As Reply
+        Do
+            Said = User.Expect(134)
+        Loop While Said.Body.StartsWith("(*)[Server] Monster ")
+    End Function
+
+    ''' <summary>
     ''' A character that has played before, standing at X, Y of map 0 with 30 HP.
     ''' </summary>
     Public Sub Place(ByVal Name As String, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Job As Integer = 0, Optional ByVal Gender As Integer = 0, Optional ByVal Gold As Integer = 0)

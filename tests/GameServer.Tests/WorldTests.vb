@@ -89,16 +89,16 @@ Public Class ChatTests
         Dim TalkerId, HearerId As Integer
         Using Talker As Client = Enter("Talker", TalkerId), Hearer As Client = Enter("Hearer", HearerId)
             Talker.Send(144, "hello there")
-            Dim Heard As Reply = Hearer.Expect(134)
+            Dim Heard As Reply = Said(Hearer)
             Assert.Equal("Talker: hello there", Heard.Body)
             Assert.Equal(CLng(TalkerId), Heard.Recog)
-            Assert.Equal("Talker: hello there", Talker.Expect(134).Body)
+            Assert.Equal("Talker: hello there", Said(Talker).Body)
             Talker.Send(144, "/Hearer psst")
-            Assert.Equal("Talker=>  psst", Hearer.Expect(134).Body)
+            Assert.Equal("Talker=>  psst", Said(Hearer).Body)
             Talker.Send(144, "/Nobody psst")
-            Assert.Equal("Nobody not found.", Talker.Expect(134).Body)
+            Assert.Equal("Nobody not found.", Said(Talker).Body)
             Talker.Send(144, "/who")
-            Assert.StartsWith("Users On: ", Talker.Expect(134).Body)
+            Assert.StartsWith("Users On: ", Said(Talker).Body)
         End Using
     End Sub
 
@@ -109,11 +109,11 @@ Public Class ChatTests
         Dim CrierId, ListenerId As Integer
         Using Crier As Client = Enter("Crier", CrierId), Listener As Client = Enter("Listener", ListenerId)
             Crier.Send(144, "!anyone?")
-            Dim Refused As Reply = Crier.Expect(134)
+            Dim Refused As Reply = Said(Crier)
             Assert.Equal("You need to be level 2 to shout.", Refused.Body)
             CType(ObjectList(CrierId), clsPlayer).Level = 2
             Crier.Send(144, "!anyone?")
-            Assert.Equal("(!)Crier: anyone?", Listener.Expect(134).Body)
+            Assert.Equal("(!)Crier: anyone?", Said(Listener).Body)
         End Using
     End Sub
 
@@ -126,7 +126,7 @@ Public Class ChatTests
             Pretender.Send(144, "@!fake news")
             GM.Send(144, "@!real news")
             ' The pretender's "@" goes nowhere: the first global line is the game master's.
-            Assert.Equal("(*)[GameMaster]  real news", Pretender.Expect(134).Body)
+            Assert.Equal("(*)[GameMaster]  real news", Said(Pretender).Body)
             GM.Send(144, "@make HPotion 2")
             Assert.StartsWith("HPotion/", GM.Expect(167).Body)
             Assert.StartsWith("HPotion/", GM.Expect(167).Body)
@@ -198,8 +198,8 @@ Public Class NpcTests
             WaitFor(Function() MonsterList.Count = Before + 1)
             Assert.Equal(Before + 1, MonsterList.Count)
             User.Send(155, "@shout", 9000)
-            Assert.Equal("(!)Guide: Hear ye", User.Expect(134).Body)
-            Assert.Equal("(*)[Guide] Hear all", User.Expect(134).Body)
+            Assert.Equal("(!)Guide: Hear ye", Said(User).Body)
+            Assert.Equal("(*)[Guide] Hear all", Said(User).Body)
         End Using
     End Sub
 End Class

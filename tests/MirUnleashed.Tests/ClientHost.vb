@@ -23,6 +23,8 @@ Public Module ClientHost
         Dim GameWindow As New Game_Server.Form1
         GameWindow.Show()
         WaitForLog(GameWindow.lstLog, "::::Game Server started::::")
+        ' As the game window's Load begins: the actor's own light takes the first light slot.
+        LoadDefaults()
     End Sub
 
     ''' <summary>
@@ -90,6 +92,9 @@ Public Module ClientHost
     ''' </summary>
     Public Sub LogIn(ByVal Login As String, ByVal Password As String)
         AtLogin()
+        ' A fresh client's character slots, which an account with no characters leaves as they are.
+        Actor.Character1.Name = ""
+        Actor.Character2.Name = ""
         Actor.CharCount = -1
         MirUnleashed.modClient.Login(Login, Password)
         WaitFor(Function() Actor.CharCount >= 0)
