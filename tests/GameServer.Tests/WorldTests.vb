@@ -217,17 +217,15 @@ Public Class FightTests
         Using Fighter As Client = Enter("Fighter", FighterId), Looker As Client = Enter("Looker", LookerId)
             Dim Field As modMap.Map = Maps("0")
             Dim DropsBefore As Integer = Field.Drops.Count
-            GMCommands.SpawnMob("Hen", "1", 6, 3, "0")
-            Dim Died As Reply = Nothing
-            For Blow As Integer = 1 To 40
-                Fighter.Send(156, "", 5, 3, 2)
-                Fighter.Expect(160)
-                Dim Seen As Reply = Looker.Expect(161)
-                Assert.Equal(CLng(FighterId), Seen.Recog)
-                If Not Equals(Field.ObjectList("6/3/0"), Nothing) AndAlso CType(ObjectList(Field.ObjectList("6/3/0")), Object).GetType Is GetType(clsMonster) AndAlso CType(ObjectList(Field.ObjectList("6/3/0")), clsMonster).IsDead Then Exit For
-                If Not Field.ObjectList.Contains("6/3/0") Then Exit For
-            Next
-            Died = Looker.Expect(138)
+            ' A hen with one HP left in front of the fighter: one blow kills it.
+            SyncLock ObjectList
+                GMCommands.SpawnMob("Hen", "1", 6, 3, "0")
+                CType(ObjectList(Field.ObjectList("6/3/0")), clsMonster).HP = 1
+            End SyncLock
+            Fighter.Send(156, "", 5, 3, 2)
+            Fighter.Expect(160)
+            Assert.Equal(CLng(FighterId), Looker.Expect(161).Recog)
+            Dim Died As Reply = Looker.Expect(138)
             Assert.Equal(3, Died.Param)
             Dim Exp As Reply = Fighter.Expect(150)
             Assert.Equal(150, Exp.Param)

@@ -26,7 +26,7 @@ Public Class StartTests
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
         Using Client As Process = Process.Start(Info)
             Try
-                Dim Window As String = Run("xdotool", "search --sync --name ""MIR Unleashed""").Split(CChar(vbLf))(0)
+                Dim Window As String = Run("timeout", "30 xdotool search --sync --name ""MIR Unleashed""").Split(CChar(vbLf))(0)
                 Threading.Thread.Sleep(1000)
                 Assert.False(Client.HasExited)
                 ' Launch, with Windowed Mode chosen as the form starts.

@@ -108,6 +108,11 @@ Public Class WorldTests
             Visitor.Send(143, "", 22, 5, 6)
             WaitFor(Function() Player(Index).Dir = 6)
             Assert.Equal(6, CInt(Player(Index).Dir))
+            ' A step (147) is queued for the visitor's walk to 23, 5.
+            Visitor.Send(135, "", 23, 5, 2, 1)
+            WaitFor(Function() Player(Index).StackExist(0))
+            Assert.Equal(PlayerActionType.Move, Player(Index).StackActionType(0))
+            Assert.Equal(23S, Player(Index).StackCordX(0))
             Dim Sword As Long
             SyncLock Game_Server.modVariables.ObjectList
                 Dim Server As Game_Server.clsPlayer = Game_Server.modVariables.ObjectList(Game_Server.modVariables.PlayerList("Visitor1"))
@@ -161,6 +166,22 @@ Public Class WorldTests
         Next
         Assert.Equal(Level + 1, CInt(Actor.Level))
         Assert.Equal(CLng(Game_Server.modVariables.ObjectList(Actor.PlayerID).Exp), Actor.Exp)
+    End Sub
+
+    <Fact>
+    Public Sub CastReachesThoseNearAsTheActorsOwn()
+        PlaceActor(25, 20)
+        Using Watcher As Client = Other("Watcher1", 25, 22)
+            CursorX = 400
+            CursorY = 100
+            ' The actor's earlier actions count as played.
+            Array.Clear(Actor.StackExist, 0, Actor.StackExist.Length)
+            Actor.StackItems = 0
+            Packets.SendCast(1)
+            Assert.Equal(CLng(Actor.PlayerID), Watcher.Expect(161).Recog)
+            Assert.True(Actor.StackExist(0))
+            Assert.Equal(PlayerActionType.Cast, Actor.StackActionType(0))
+        End Using
     End Sub
 
     <Fact>

@@ -109,7 +109,9 @@ Public Class Client
     ''' Skips other packets until one with this ident arrives.
     ''' </summary>
     Public Function Expect(ByVal Ident As Integer) As Reply
+        Dim Until As Date = Now.AddSeconds(15)
         Do
+            If Now > Until Then Throw New Xunit.Sdk.XunitException("No packet " & Ident & " within 15 seconds")
             Dim Got As Reply = Receive()
             If Got Is Nothing Then Throw New Xunit.Sdk.XunitException("Closed before packet " & Ident)
             If Got.Ident = Ident Then Return Got
@@ -117,7 +119,8 @@ Public Class Client
     End Function
 
     Public Function IsClosed() As Boolean
-        Do
+        Dim Until As Date = Now.AddSeconds(15)
+        Do Until Now > Until
             Dim Got As Reply = Receive()
             If Got Is Nothing Then Return True
         Loop
