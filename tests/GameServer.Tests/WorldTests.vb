@@ -244,7 +244,11 @@ Public Class FightTests
         Place("Bait", 30, 3)
         Dim Id As Integer
         Using User As Client = Enter("Bait", Id)
-            GMCommands.SpawnMob("Hen", "1", 31, 3, "0")
+            ' With no agility to dodge, every strike of the hen lands.
+            SyncLock ObjectList
+                CType(ObjectList(Id), clsPlayer).Agility = 0
+                GMCommands.SpawnMob("Hen", "1", 31, 3, "0")
+            End SyncLock
             Dim Hit As Reply = User.Expect(161)
             Assert.Equal(3, Hit.Param)
             Dim Struck As Reply = User.Expect(162)
