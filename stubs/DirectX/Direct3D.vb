@@ -171,11 +171,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public ReadOnly RenderState As New RenderStates
         Public ReadOnly TextureState As New TextureStates
         Public RenderTarget As Surface
-        ''' <summary>
-        ''' Scenes begun and presented, for a reader that wants to know the loop runs.
-        ''' </summary>
-        Public ScenesPresented As Integer
-        Private InScene As Boolean
         Private ReadOnly BackBuffer As Surface
 
         Public Sub New(ByVal Adapter As Integer, ByVal Type As DeviceType, ByVal RenderWindow As IntPtr, ByVal Flags As CreateFlags, ByVal Parameters() As PresentParameters)
@@ -188,15 +183,12 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Sub BeginScene()
-            InScene = True
         End Sub
 
         Public Sub EndScene()
-            InScene = False
         End Sub
 
         Public Sub Present()
-            ScenesPresented += 1
         End Sub
 
         Public Sub SetRenderTarget(ByVal Index As Integer, ByVal Target As Surface)
@@ -253,28 +245,19 @@ Namespace Microsoft.DirectX.Direct3D
     Public Class Sprite
         Implements IDisposable
 
-        Private ReadOnly Owner As Device
-        Public Drawing As Boolean
-        ''' <summary>
-        ''' Textures drawn since Begin, a Nothing texture (a blank placeholder) among them.
-        ''' </summary>
-        Public DrawCount As Integer
-
         Public Sub New(ByVal Device As Device)
-            Owner = Device
         End Sub
 
         Public Sub Begin(ByVal Flags As SpriteFlags)
-            Drawing = True
-            DrawCount = 0
         End Sub
 
+        ''' <summary>
+        ''' Draws nothing; a Nothing texture (a blank placeholder) is taken like any other.
+        ''' </summary>
         Public Sub Draw(ByVal SourceTexture As Texture, ByVal SourceRectangle As Rectangle, ByVal Center As Vector3, ByVal Position As Vector3, ByVal Colour As Color)
-            DrawCount += 1
         End Sub
 
         Public Sub [End]()
-            Drawing = False
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -285,20 +268,17 @@ Namespace Microsoft.DirectX.Direct3D
         Implements IDisposable
 
         Public Width As Single
-        Public Drawing As Boolean
 
         Public Sub New(ByVal Device As Device)
         End Sub
 
         Public Sub Begin()
-            Drawing = True
         End Sub
 
         Public Sub Draw(ByVal VertexList() As Vector2, ByVal Colour As Color)
         End Sub
 
         Public Sub [End]()
-            Drawing = False
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
