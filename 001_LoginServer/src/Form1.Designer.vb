@@ -80,7 +80,7 @@ Partial Class Form1
         Me.ClientSize = New System.Drawing.Size(488, 251)
         Me.Controls.Add(Me.lblUserCount)
         Me.Controls.Add(Me.lstLog)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.MaximizeBox = False
         Me.Menu = Me.mnuMain
         Me.Name = "Form1"

@@ -64,6 +64,7 @@ Module modMainServer
     End Sub
 
     Private Sub Socket_onAccept(ByVal State As modSocket.State) Handles Socket.onAccept
+        UserCount += 1
         If CheckIPBan(Socket.SocketList.GetIP(State.Index)) Then
             AddLog("Login Server", Socket.SocketList.GetIP(State.Index) & " was disconnected for banned IP.")
             Log("User Disconnected", Socket.SocketList.GetIP(State.Index) & " was disconnected for banned IP.")
@@ -75,7 +76,6 @@ Module modMainServer
         Packets.SendClientVersionRequest(State.ConnectionTime, State.Index)
         AddLog("Socket", Socket.SocketList.GetIP(State.Index) & " Connected.")
         Log("User Connected", "IP: " & Socket.SocketList.GetIP(State.Index))
-        UserCount += 1
         FrmMain.UpdateUserCount()
     End Sub
 

@@ -125,7 +125,7 @@ Partial Class Form1
         Me.Controls.Add(Me.lstPlayers)
         Me.Controls.Add(Me.lblUserCount)
         Me.Controls.Add(Me.lstLog)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
         Me.Menu = Me.mnuMain

@@ -79,7 +79,7 @@ Public Class Form1
         Me.Close()
         ' Close runs FormClosing first, so players are warned and item IDs saved before the
         ' relaunch.
-        Shell("Game Server.exe")
+        Shell("""" & Application.ExecutablePath & """")
     End Sub
 
     Private Sub mnuSendGlobalMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSendGlobalMessage.Click

@@ -248,6 +248,7 @@ Public Class clsPlayer
 
                 Counter += 1
             End While
+            Weight += TotalWeight
 
             Reader.Close()
             Cmd.Dispose()
@@ -353,9 +354,9 @@ Public Class clsPlayer
                 If StartItemInfo.Type = ItemType.Armour Then
                     Select Case StartItemInfo.Type2
                         Case SubItemType.FemaleArmour
-                            If Gender = Genders.Female Then GoTo SkipItem
-                        Case SubItemType.MaleArmour
                             If Gender = Genders.Male Then GoTo SkipItem
+                        Case SubItemType.MaleArmour
+                            If Gender = Genders.Female Then GoTo SkipItem
                     End Select
                 End If
                 'Create Item And Place In Bag
@@ -1064,12 +1065,11 @@ SkipItem:
                 Case ItemType.Armour
                     Select Case .Type2
                         Case SubItemType.FemaleArmour
-                            ' By the code, the FemaleArmour sub-type is accepted only for
-                            ' Genders.Male, and MaleArmour only for Genders.Female. FirstLogin's
-                            ' skip rule uses the same pairing, so the two must change together.
-                            If Gender <> Genders.Male Then Return 3
-                        Case SubItemType.MaleArmour
+                            ' The FemaleArmour sub-type is accepted only for Genders.Female, and
+                            ' MaleArmour only for Genders.Male, as FirstLogin's skip rule gives them.
                             If Gender <> Genders.Female Then Return 3
+                        Case SubItemType.MaleArmour
+                            If Gender <> Genders.Male Then Return 3
                     End Select
             End Select
         End With

@@ -985,12 +985,11 @@ Module modMainServer
                 End If
             End If
         Next A
-        Containers2.Clear()
 
         Dim Containers3 As Hashtable = GetLocalObjects(X, Y, Player.Map, 15, 15, -1)
-        For A As Integer = 0 To Containers.Count - 1
-            If Not Containers(A) Is Nothing Then
-                StateID = Containers(A)
+        For A As Integer = 0 To Containers3.Count - 1
+            If Not Containers3(A) Is Nothing Then
+                StateID = Containers3(A)
                 If Not Containers2.Contains(StateID) And Not StateID = Player.StateId Then
                     Packets.SendHit(StateID, Player.StateId, AppearOptions.PlayerAppears, Player.Dir)
                     Containers2.Add(StateID, "")

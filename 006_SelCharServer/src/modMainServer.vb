@@ -34,6 +34,7 @@ Module modMainServer
     End Function
 
     Private Sub Socket_onAccept(ByVal State As modSocket.State) Handles Socket.onAccept
+        UserCount += 1
         If CheckIPBan(Socket.SocketList.GetIP(State.Index)) Then
             AddLog("SelChar Server", Socket.SocketList.GetIP(State.Index) & " was disconnected for banned IP.")
             Socket.EndConnection(State.Index)
@@ -41,7 +42,6 @@ Module modMainServer
         End If
         AddLog("Socket", Socket.SocketList.GetIP(State.Index) & " Connected.")
         Log("User Connected", "IP: " & Socket.SocketList.GetIP(State.Index))
-        UserCount += 1
         FrmMain.UpdateUserCount()
     End Sub
 
@@ -131,14 +131,16 @@ Module modMainServer
     End Function
 
     ''' <summary>
-    ''' LoginID/Name/Hair/Class/Gender. Fails with 5 when creation is off, 3 for a name that is not
+    ''' LoginID/Name/Hair/Class/Gender, made for the account this connection showed its certificate
+    ''' for. Fails with 5 when creation is off or there is none, 3 for a name that is not
     ''' 5-10 letters and digits, 1 for a name any row holds, 2 for a third character, 4 on SQL error.
     ''' </summary>
     Private Sub NewChar(ByVal Body As String, ByVal State As modSocket.State)
         Dim Fields() As String = Split(Body, "/")
         If Not Config.EnableCreateChar Then Packets.SendNewCharFail(State.Index, 5) : Exit Sub
         If Fields.Length < 5 Then Packets.SendNewCharFail(State.Index, 4) : Exit Sub
-        Dim Login As String = Fields(0)
+        Dim Login As String = Socket.SocketList.GetLogin(State.Index)
+        If Login = "" Then Packets.SendNewCharFail(State.Index, 5) : Exit Sub
         Dim Name As String = Fields(1)
         If Name.Length < 5 Or Name.Length > 10 Or IsValidString(Name) Then Packets.SendNewCharFail(State.Index, 3) : Exit Sub
         Try

@@ -44,7 +44,7 @@ Public Class EnterGameTests
                 Items.Add(Got.Body.Split("/"c)(0))
                 Got = User.Receive()
             Loop
-            Assert.Equal({"WoodenSword", "BaseDress(F)", "Candle"}, Items)
+            Assert.Equal({"WoodenSword", "BaseDress(M)", "Candle"}, Items)
             Assert.Equal(133, Got.Ident)
             Assert.Equal(100, Got.Param)
             Assert.Equal(134, User.Receive().Ident)
@@ -101,7 +101,7 @@ Public Class EnterGameTests
                 Items.Add(Got.Body.Split("/"c)(0))
                 Got = User.Receive()
             Loop
-            Assert.Equal({"WoodenSword", "BaseDress(M)", "Candle"}, Items)
+            Assert.Equal({"WoodenSword", "BaseDress(F)", "Candle"}, Items)
         End Using
     End Sub
 End Class

@@ -180,8 +180,12 @@ Public Class NpcTests
             Assert.Equal("Thank you for the candle, lady.", User.Expect(152).Body)
             User.Send(155, "@outlaw", 9000)
             Assert.Equal("You are a good citizen.", User.Expect(152).Body)
-            User.Send(155, "@luck", 9000)
-            Assert.Equal("Not today.", User.Expect(152).Body)
+            Dim Answers As New List(Of String)
+            Do
+                User.Send(155, "@luck", 9000)
+                Answers.Add(User.Expect(152).Body)
+            Loop Until Answers.Contains("Lucky.") Or Answers.Count = 40
+            Assert.Contains("Lucky.", Answers)
         End Using
     End Sub
 
@@ -258,14 +262,22 @@ Public Class FightTests
     End Sub
 
     <Fact>
-    Public Sub MagicNeedsTheCastersOwnCell()
+    Public Sub MagicNeedsTheCastersOwnCellAndIsShownOnce()
         Place("Caster", 3, 8)
         Place("Onlooker", 3, 9)
         Dim CasterId, OnlookerId As Integer
         Using Caster As Client = Enter("Caster", CasterId), Onlooker As Client = Enter("Onlooker", OnlookerId)
             Caster.Send(166, "", 3, 8, 4)
             Caster.Expect(160)
-            Assert.Equal(CLng(CasterId), Onlooker.Expect(161).Recog)
+            ' The onlooker's own refused turn (142) comes after every hit the cast sent it.
+            Onlooker.Send(143, "", 9, 9, 2)
+            Dim Hits As Integer
+            Dim Got As Reply = Onlooker.Expect(161)
+            Do Until Got.Ident = 142
+                If Got.Ident = 161 AndAlso Got.Recog = CasterId Then Hits += 1
+                Got = Onlooker.Receive()
+            Loop
+            Assert.Equal(1, Hits)
             Caster.Send(166, "", 4, 8, 4)
             Assert.Equal(159, Caster.Expect(159).Ident)
         End Using
@@ -295,6 +307,8 @@ Public Class ItemTests
             Dim Player As clsPlayer = ObjectList(DresserId)
             Dim Sword As Long = Give(Player, "WoodenSword", Dresser)
             Dim Helmet As Long = Give(Player, "IronHelmet", Dresser)
+            Dim Dress As Long = Give(Player, "BaseDress(M)", Dresser)
+            Dim Gown As Long = Give(Player, "BaseDress(F)", Dresser)
             ' The looks the admirer got when the dresser came into view.
             Assert.Equal("0/0/0/0", Admirer.Expect(178).Body)
             Dresser.Send(174, "", Sword, EquipType.Weapon)
@@ -309,6 +323,11 @@ Public Class ItemTests
             Assert.Equal("0/0/0/0", Admirer.Expect(178).Body)
             Dresser.Send(175, "", Sword)
             Assert.Equal(177, Dresser.Expect(177).Ident)
+            ' A man wears the male dress, not the female one.
+            Dresser.Send(174, "", Gown, EquipType.FemaleArmour)
+            Assert.Equal(3L, Dresser.Expect(176).Recog)
+            Dresser.Send(174, "", Dress, EquipType.FemaleArmour)
+            Assert.Equal(Dress, Dresser.Expect(169).Recog)
         End Using
     End Sub
 
@@ -350,7 +369,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub SavedGoldPkPointsAndItemBonusesComeBack()
+    Public Sub SavedGoldPkPointsItemBonusesAndBagWeightComeBack()
         Place("Keeper", 26, 30, 0, 0, 500)
         Dim Id As Integer
         Using User As Client = Enter("Keeper", Id)
@@ -371,6 +390,11 @@ Public Class ItemTests
             Assert.Equal(150, Player.PKPoint)
             Assert.Equal(500L, Player.Gold)
             Assert.Equal(3S, Player.BagItems(0).PlusHWeight)
+            ' The sword's weight 5 is in the bag, and leaves it when worn.
+            Assert.Equal(5, Player.Weight)
+            User.Send(174, "", Player.BagItems(0).ItemID, EquipType.Weapon)
+            User.Expect(169)
+            Assert.Equal(0, Player.Weight)
         End Using
     End Sub
 End Class

@@ -73,6 +73,22 @@ Public Class SelCharTests
     End Sub
 
     <Fact>
+    Public Sub BannedAddressIsDisconnectedAndNotCounted()
+        WaitFor(Function() FrmMain.lblUserCount.Text = "User Count: 0")
+        BannedIPs.Add("test", "127.0.0.1")
+        Try
+            Using User As New Client(17100)
+                Assert.True(User.IsClosed())
+            End Using
+        Finally
+            BannedIPs.Remove("test")
+        End Try
+        Threading.Thread.Sleep(200)
+        Application.DoEvents()
+        Assert.Equal("User Count: 0", FrmMain.lblUserCount.Text)
+    End Sub
+
+    <Fact>
     Public Sub WrongCertificateIsRefused()
         LoggedIn("acct3").Dispose()
         Using User As New Client(17100)
@@ -97,6 +113,11 @@ Public Class SelCharTests
                 Config.EnableCreateChar = True
             End Try
         End Using
+        ' A connection that showed no certificate makes no character, whatever account it names.
+        Using Stranger As New Client(17100)
+            Assert.Equal(5L, Create(Stranger, "acct4", "Sneaky4").Recog)
+        End Using
+        Assert.Empty(Rows("SELECT Character FROM TBL_Chars WHERE Character = @Value", "Sneaky4"))
     End Sub
 
     <Fact>
