@@ -52,6 +52,8 @@ Public Class Form1
                 Images.ImageFile(Index) = Nothing
             End If
         Next
+        ImageCount = 0
+        Images = New clsImages
         Me.picMain.Image = Nothing
         Me.Text = "[ Image Viewer: " & FileName & ".gil ]"
         ' FileMode.Create truncates a library that already exists under the same name.
@@ -69,8 +71,7 @@ Public Class Form1
     ''' </summary>
     Private Sub btnImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImport.Click
         If CurrentFile = "" Then MsgBox("Please open an image library or create a new one.", MsgBoxStyle.Information) : Exit Sub
-        dlgImport.ShowDialog()
-        If dlgImport.FileName = "" Then Exit Sub
+        If dlgImport.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim ImageImport As IO.FileStream
         Dim OX As String
         ' An empty entry cancels the whole import, while a non-numeric one asks again. IsNumeric
@@ -114,8 +115,7 @@ Public Class Form1
     ''' </summary>
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         If CurrentFile = "" Then MsgBox("There is no current image library open.", MsgBoxStyle.Exclamation) : Exit Sub
-        dlgExport.ShowDialog()
-        If dlgExport.FileName = "" Then Exit Sub
+        If dlgExport.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim OutImage As New Bitmap(Images.Image(CurrentIndex))
         OutImage.Save(dlgExport.FileName)
     End Sub
@@ -135,8 +135,7 @@ Public Class Form1
                 ' last slot. With ImageCount 4 this goes 4 to 3 and back to 4.
                 CurrentIndex -= 1
             ElseIf Response = MsgBoxResult.Yes Then
-                dlgImport.ShowDialog()
-                If dlgImport.FileName = "" Then Exit Sub
+                If dlgImport.ShowDialog() <> DialogResult.OK Then Exit Sub
                 ' Growing ImageCount and all six parallel arrays together keeps the new last slot
                 ' valid for every array before AddImage writes to it.
                 ImageCount += 1
@@ -240,8 +239,7 @@ Public Class Form1
     ''' </summary>
     Private Sub mnuSaveAs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSaveAs.Click
         If CurrentFile = "" Then MsgBox("There is no current image library open.", MsgBoxStyle.Information) : Exit Sub
-        dlgSaveAs.ShowDialog()
-        If dlgSaveAs.FileName = "" Then Exit Sub
+        If dlgSaveAs.ShowDialog() <> DialogResult.OK Then Exit Sub
         CreateFileFormat()
         Dim Dst As New IO.FileStream(dlgSaveAs.FileName, IO.FileMode.OpenOrCreate)
         Dst.Write(File, 0, File.Length)
@@ -258,8 +256,7 @@ Public Class Form1
     ''' </summary>
     Private Sub mnuOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpen.Click
         Dim Src As IO.FileStream
-        dlgOpen.ShowDialog()
-        If dlgOpen.FileName = "" Then Exit Sub
+        If dlgOpen.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim Index As Integer
         For Index = 0 To ImageCount
             If Images.Image IsNot Nothing Then
@@ -273,9 +270,10 @@ Public Class Form1
         ReDim File(Src.Length)
         Src.Read(File, 0, Src.Length)
         Src.Close()
-        ' A missing index file only shows a message here. It does not end the procedure.
+        ' A missing index file shows a message and ends the procedure.
         If Not IO.File.Exists(IO.Path.GetDirectoryName(dlgOpen.FileName) & "\" & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix") Then
             MsgBox("Could not find index file " & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix.", MsgBoxStyle.Exclamation, "Error file not found")
+            Exit Sub
         End If
         Src = New IO.FileStream(IO.Path.GetDirectoryName(dlgOpen.FileName) & "\" & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix", IO.FileMode.Open)
         ReDim File2(Src.Length)
@@ -360,7 +358,7 @@ Public Class Form1
             If dlgExportRange.SelectedPath <> "" Then
                 If Images.Image(i) Is Nothing Then Exit Sub
                 Dim TmpImage As New Bitmap(Images.Image(i))
-                TmpImage.Save(dlgExportRange.SelectedPath & "\" & CStr(i) & ".bmp")
+                TmpImage.Save(IO.Path.Combine(dlgExportRange.SelectedPath, CStr(i) & ".bmp"))
             End If
         Next
         MsgBox("Export Complete.", MsgBoxStyle.Information)

@@ -3,12 +3,38 @@ Imports System.Reflection
 Imports Image_Viewer
 Imports Xunit
 
-' The viewer's jobs that run without a modal dialog, driven through Form1's own handlers.
+' The viewer's jobs, driven through Form1's own handlers; its modal dialogs are answered as a user
+' answers them, with their own OK and Cancel buttons.
 Public Class ViewerTests
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "viewer" & Guid.NewGuid().ToString("N"))
 
     Private Shared Sub Click(ByVal Target As Object, ByVal Handler As String)
         Target.GetType().GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, New Object() {Target, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Runs the handler and answers each dialog it opens in turn: Nothing presses Cancel, any other
+    ''' reply is typed into the dialog's text box (if not empty) and OK pressed. A dialog past the
+    ''' replies is cancelled.
+    ''' </summary>
+    Private Shared Sub ClickAnswering(ByVal Target As Form, ByVal Handler As String, ByVal ParamArray Replies() As String)
+        Dim Pending As New Queue(Of String)(Replies)
+        Dim Answered As New List(Of Form)
+        Using Answerer As New Timer With {.Interval = 200}
+            AddHandler Answerer.Tick, Sub()
+                                          Dim Dialog As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+                                          If Dialog Is Target OrElse Not Dialog.Visible OrElse Answered.Contains(Dialog) Then Exit Sub
+                                          Answered.Add(Dialog)
+                                          Dim Reply As String = If(Pending.Count > 0, Pending.Dequeue(), Nothing)
+                                          If Reply Is Nothing Then Dialog.CancelButton.PerformClick() : Exit Sub
+                                          For Each Box As Control In Dialog.Controls
+                                              If TypeOf Box Is TextBox AndAlso Reply <> "" Then Box.Text = Reply
+                                          Next
+                                          Dialog.AcceptButton.PerformClick()
+                                      End Sub
+            Answerer.Start()
+            Click(Target, Handler)
+        End Using
     End Sub
 
     Private Function MakePicture(ByVal Name As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Shade As Color) As String
@@ -65,6 +91,44 @@ Public Class ViewerTests
         Click(Viewer, "btnPrevious_Click")
         Assert.Equal(0, CurrentIndex)
         Assert.Equal("20 x 30", Viewer.lblDimen.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ExportRangeWritesIntoTheChosenFolder()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Dim Target As String = Path.Combine(Folder, "xr")
+        Directory.CreateDirectory(Target)
+        Viewer.dlgExportRange.SelectedPath = Target
+        ClickAnswering(Viewer, "mnuExportRange_Click", "", "0", "1", "")
+        Assert.Equal({"0.bmp", "1.bmp"}, Directory.GetFiles(Target).Select(Function(Name) Path.GetFileName(Name)).OrderBy(Function(Name) Name))
+        Assert.Equal(New Size(7, 9), New Bitmap(Path.Combine(Target, "1.bmp")).Size)
+    End Sub
+
+    <Fact>
+    Public Sub CancelInAFileDialogLeavesTheLastChosenFileAlone()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Click(Viewer, "mnuSave_Click")
+        Dim Earlier As String = Path.Combine(Folder, "earlier.bmp")
+        IO.File.WriteAllText(Earlier, "earlier")
+        Viewer.dlgExport.FileName = Earlier
+        ClickAnswering(Viewer, "btnExport_Click")
+        Assert.Equal("earlier", IO.File.ReadAllText(Earlier))
+        Viewer.dlgOpen.FileName = CurrentFile
+        Images.OffsetX(0) = 99
+        ClickAnswering(Viewer, "mnuOpen_Click")
+        Assert.Equal(99, Images.OffsetX(0))
+    End Sub
+
+    <Fact>
+    Public Sub NewStartsEmptyAndOpeningItWithoutIndexOnlyWarns()
+        Dim Viewer As Form1 = LibraryWithTwoPictures()
+        Viewer.dlgNew.SelectedPath = Folder
+        ClickAnswering(Viewer, "mnuNew_Click", "", "fresh")
+        Assert.Equal(0, ImageCount)
+        Assert.Equal("0 of 0", Viewer.lblImageNumber.Text)
+        Viewer.dlgOpen.FileName = Path.Combine(Folder, "fresh.gil")
+        ClickAnswering(Viewer, "mnuOpen_Click", "", "")
+        Assert.False(IO.File.Exists(Path.Combine(Folder, "fresh.gix")))
     End Sub
 
     <Fact>
