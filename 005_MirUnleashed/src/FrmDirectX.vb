@@ -124,8 +124,8 @@ Public Class FrmDirectX
 
         FormHandle = Me.Handle
 
-        ' Load does not finish until GameLoop returns.
-        GameLoop()
+        ' GameLoop starts once Load has returned, so the window is shown and takes the keyboard.
+        BeginInvoke(New MethodInvoker(AddressOf GameLoop))
 
     End Sub
 

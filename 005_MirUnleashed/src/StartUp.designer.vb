@@ -115,6 +115,7 @@ Partial Class StartUp
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoSize = True
         Me.ClientSize = New System.Drawing.Size(503, 97)
         Me.ControlBox = False
         Me.Controls.Add(Me.Label4)

@@ -963,7 +963,11 @@ Module modClient
         Race = head.wParam
         Select Case Race
             Case 1
-                ProcessPlayerAction(PlayerActionType.Die, PlayerID, Player(PlayerGameIndex(PlayerID)).Dir, 0, Player(PlayerGameIndex(PlayerID)).X, Player(PlayerGameIndex(PlayerID)).Y, True)
+                If Not PlayerID = Actor.PlayerID Then
+                    ProcessPlayerAction(PlayerActionType.Die, PlayerID, Player(PlayerGameIndex(PlayerID)).Dir, 0, Player(PlayerGameIndex(PlayerID)).X, Player(PlayerGameIndex(PlayerID)).Y, True)
+                Else
+                    ProcessPlayerAction(PlayerActionType.Die, PlayerID, Actor.Dir, 0, Actor.X, Actor.Y, True)
+                End If
             Case 2
             Case 3
                 ProcessMobAction(PlayerActionType.Die, PlayerID, Mob(MobGameIndex(PlayerID)).Direction, Mob(MobGameIndex(PlayerID)).X, Mob(MobGameIndex(PlayerID)).Y)
