@@ -5,32 +5,42 @@ Module Defaults
     Public Const LOGO_SCREEN As Integer = 0
     Public Const GAME_SCREEN As Integer = 1
 
-    ' Panel indexes into GUI: the number the code itself uses for a panel where it uses one
-    ' (GUI(1) login, GUI(2) map name, GUI(4) character creation, GUI(8) NPC dialog); the others
-    ' follow their image numbers upward.
+    ' Panel indexes into GUI: the number the code itself uses for a panel (GUI(0) the bottom bar,
+    ' GUI(1) login, GUI(2) map name, GUI(3) chat, GUI(4) character creation, GUI(5) notice, GUI(6)
+    ' the HP bar, GUI(8) NPC dialog, GUI(9) magic book, GUI(10) character, GUI(11) bag, GUI(18)
+    ' ghost form, GUI(19) belt, GUI(20) hero skills, GUI(21) the experience bar, GUI(100) the info
+    ' box); a panel that no such use fits takes a number nothing else reads.
     Public Const HUD_BAR As Integer = 0
     Public Const LOGIN_GUI As Integer = 1
     Public Const HUD_BAR_PA As Integer = 2
+    Public Const PUBLIC_CHAT_GUI As Integer = 3
     Public Const LOADING_GCO_GUI As Integer = 4
-    Public Const MINIMAP_GUI As Integer = 6
+    Public Const NOTICE_GUI As Integer = 5
+    Public Const HPMPBAR_GEO_FILL_GUI As Integer = 6
     Public Const NPC_DIALOG_GUI As Integer = 8
-    Public Const NPCLIST_GUI As Integer = 9
-    Public Const XPBAR_GEO_FILL_GUI As Integer = 10
-    Public Const HPMPBAR_GEO_FILL_GUI As Integer = 11
+    Public Const MAGIC_BOOK_GUI As Integer = 9
+    Public Const CHARACTER_GUI As Integer = 10
+    Public Const INVENTORY_GUI As Integer = 11
     Public Const WHISPER_BOX_GUI As Integer = 12
     Public Const SHOUT_BOX_GUI As Integer = 13
     Public Const GROUP_BOX_GUI As Integer = 14
     Public Const AVA_GUI As Integer = 15
     Public Const PARTY_BOX_GUI As Integer = 16
     Public Const ANIMATION_GUI As Integer = 17
-    Public Const SLIDER_INDICATOR_GUI As Integer = 18
-    Public Const CURSOR_IMAGE_GUI As Integer = 19
-    Public Const XPBAR_POST_PA As Integer = 20
-    Public Const HPMPBAR_POST_PA As Integer = 21
+    Public Const GHOST_FORM_GUI As Integer = 18
+    Public Const BELT_GUI As Integer = 19
+    Public Const HERO_SKILL_GUI As Integer = 20
+    Public Const XPBAR_GEO_FILL_GUI As Integer = 21
     Public Const DIALOG_EXT_GUI As Integer = 22
+    Public Const MINIMAP_GUI As Integer = 23
+    Public Const NPCLIST_GUI As Integer = 24
     Public Const BLANK_QUEST_HUD_GUI As Integer = 25
-    Public Const PUBLIC_CHAT_GUI As Integer = 26
+    Public Const SLIDER_INDICATOR_GUI As Integer = 26
     Public Const FPS_GUI As Integer = 27
+    Public Const CURSOR_IMAGE_GUI As Integer = 28
+    Public Const XPBAR_POST_PA As Integer = 29
+    Public Const HPMPBAR_POST_PA As Integer = 30
+    Public Const INFO_BOX_GUI As Integer = 100
 
     ' Button indexes into MenuButton: the quest buttons are the 8 to 13 that MirButtons sets up;
     ' the others follow their image numbers upward around them.
@@ -53,6 +63,11 @@ Module Defaults
     Public Const NEXT_SCREEN_BUTTON As Integer = 16
     Public Const PLAY_BUTTON As Integer = 17
     Public Const CREATE_BUTTON As Integer = 18
+    ' The info box's buttons: OK and Yes share a spot, and so do the two No buttons.
+    Public Const INFO_YES_BUTTON As Integer = 97
+    Public Const INFO_NO_BUTTON As Integer = 98
+    Public Const INFO_CANCEL_BUTTON As Integer = 99
+    Public Const INFO_OK_BUTTON As Integer = 100
 
     ''' <summary>
     ''' Resets player, screen and panel state to start-up values. The order matters: several panels
@@ -144,8 +159,8 @@ Module Defaults
         GUI(NPC_DIALOG_GUI).X = 416
         GUI(NPC_DIALOG_GUI).DefaultFade = 1
         GUI(NPC_DIALOG_GUI).Image = 7
-        GUI(NPC_DIALOG_GUI).Background = 1
-        GUI(NPC_DIALOG_GUI).Screen = LOGO_SCREEN
+        GUI(NPC_DIALOG_GUI).Background = 0
+        GUI(NPC_DIALOG_GUI).Screen = GAME_SCREEN
 
         GUI(NPCLIST_GUI).Exist = True
         GUI(NPCLIST_GUI).Dragable = False
@@ -297,8 +312,8 @@ Module Defaults
         GUI(PUBLIC_CHAT_GUI).Exist = True
         GUI(PUBLIC_CHAT_GUI).Dragable = True
         GUI(PUBLIC_CHAT_GUI).Selectable = True
-        GUI(PUBLIC_CHAT_GUI).Visible = False
-        GUI(PUBLIC_CHAT_GUI).Y = 10
+        GUI(PUBLIC_CHAT_GUI).Visible = True
+        GUI(PUBLIC_CHAT_GUI).Y = 509
         GUI(PUBLIC_CHAT_GUI).X = 10
         GUI(PUBLIC_CHAT_GUI).DefaultFade = 0.8D
         GUI(PUBLIC_CHAT_GUI).Image = 26
@@ -327,6 +342,89 @@ Module Defaults
         GUI(LOGIN_GUI).Image = 2
         GUI(LOGIN_GUI).Background = 0
         GUI(LOGIN_GUI).Screen = LOGO_SCREEN
+
+        GUI(NOTICE_GUI).Exist = True
+        GUI(NOTICE_GUI).Dragable = False
+        GUI(NOTICE_GUI).Selectable = False
+        GUI(NOTICE_GUI).Visible = True
+        GUI(NOTICE_GUI).Y = 100
+        GUI(NOTICE_GUI).X = 200
+        GUI(NOTICE_GUI).DefaultFade = 1
+        GUI(NOTICE_GUI).Image = 31
+        GUI(NOTICE_GUI).Background = 3
+        GUI(NOTICE_GUI).Screen = LOGO_SCREEN
+
+        ' The windows that the game buttons and F9 to F11 open start closed.
+        GUI(MAGIC_BOOK_GUI).Exist = True
+        GUI(MAGIC_BOOK_GUI).Dragable = True
+        GUI(MAGIC_BOOK_GUI).Selectable = True
+        GUI(MAGIC_BOOK_GUI).Visible = False
+        GUI(MAGIC_BOOK_GUI).Y = 40
+        GUI(MAGIC_BOOK_GUI).X = 244
+        GUI(MAGIC_BOOK_GUI).DefaultFade = 0.8D
+        GUI(MAGIC_BOOK_GUI).Image = 22
+        GUI(MAGIC_BOOK_GUI).Background = 0
+        GUI(MAGIC_BOOK_GUI).Screen = GAME_SCREEN
+
+        GUI(CHARACTER_GUI).Exist = True
+        GUI(CHARACTER_GUI).Dragable = True
+        GUI(CHARACTER_GUI).Selectable = True
+        GUI(CHARACTER_GUI).Visible = False
+        GUI(CHARACTER_GUI).Y = 40
+        GUI(CHARACTER_GUI).X = 10
+        GUI(CHARACTER_GUI).DefaultFade = 0.8D
+        GUI(CHARACTER_GUI).Image = 13
+        GUI(CHARACTER_GUI).Background = 0
+        GUI(CHARACTER_GUI).Screen = GAME_SCREEN
+
+        GUI(INVENTORY_GUI).Exist = True
+        GUI(INVENTORY_GUI).Dragable = True
+        GUI(INVENTORY_GUI).Selectable = True
+        GUI(INVENTORY_GUI).Visible = False
+        GUI(INVENTORY_GUI).Y = 40
+        GUI(INVENTORY_GUI).X = 530
+        GUI(INVENTORY_GUI).DefaultFade = 0.8D
+        GUI(INVENTORY_GUI).Image = 23
+        GUI(INVENTORY_GUI).Background = 0
+        GUI(INVENTORY_GUI).Screen = GAME_SCREEN
+
+        GUI(GHOST_FORM_GUI).Exist = True
+        GUI(GHOST_FORM_GUI).Dragable = True
+        GUI(GHOST_FORM_GUI).Selectable = True
+        GUI(GHOST_FORM_GUI).Visible = False
+        GUI(GHOST_FORM_GUI).Y = 200
+        GUI(GHOST_FORM_GUI).X = 200
+        GUI(GHOST_FORM_GUI).DefaultFade = 0.8D
+        GUI(GHOST_FORM_GUI).Image = 28
+        GUI(GHOST_FORM_GUI).Background = 0
+        GUI(GHOST_FORM_GUI).Screen = GAME_SCREEN
+
+        GUI(BELT_GUI).Exist = True
+        GUI(BELT_GUI).Dragable = True
+        GUI(BELT_GUI).Selectable = True
+        GUI(BELT_GUI).Visible = True
+        GUI(BELT_GUI).Y = 494
+        GUI(BELT_GUI).X = 400
+        GUI(BELT_GUI).DefaultFade = 0.8D
+        GUI(BELT_GUI).Image = 29
+        GUI(BELT_GUI).Background = 0
+        GUI(BELT_GUI).Screen = GAME_SCREEN
+
+        GUI(HERO_SKILL_GUI).Exist = True
+        GUI(HERO_SKILL_GUI).Dragable = True
+        GUI(HERO_SKILL_GUI).Selectable = True
+        GUI(HERO_SKILL_GUI).Visible = False
+        GUI(HERO_SKILL_GUI).Y = 150
+        GUI(HERO_SKILL_GUI).X = 200
+        GUI(HERO_SKILL_GUI).DefaultFade = 0.8D
+        GUI(HERO_SKILL_GUI).Image = 30
+        GUI(HERO_SKILL_GUI).Background = 0
+        GUI(HERO_SKILL_GUI).Screen = GAME_SCREEN
+
+        ' RenderGUI draws the info box whenever InfoBoxShow is set, on any screen.
+        GUI(INFO_BOX_GUI).Y = 230
+        GUI(INFO_BOX_GUI).X = 250
+        GUI(INFO_BOX_GUI).Image = 1
 
         MenuButton(PANEL_CLOSE_BUTTON).Exist = True
         MenuButton(PANEL_CLOSE_BUTTON).Visible = True
@@ -510,6 +608,16 @@ Module Defaults
         MenuButton(PLAY_BUTTON).Image2 = 31
         MenuButton(PLAY_BUTTON).X = GUI(LOGIN_GUI).X + 344
         MenuButton(PLAY_BUTTON).Y = GUI(LOGIN_GUI).Y + 128
+
+        ' CheckInfoBoxButtons shows these while the info box is up.
+        MenuButton(INFO_YES_BUTTON).X = 320
+        MenuButton(INFO_YES_BUTTON).Y = 330
+        MenuButton(INFO_NO_BUTTON).X = 440
+        MenuButton(INFO_NO_BUTTON).Y = 330
+        MenuButton(INFO_CANCEL_BUTTON).X = 440
+        MenuButton(INFO_CANCEL_BUTTON).Y = 330
+        MenuButton(INFO_OK_BUTTON).X = 320
+        MenuButton(INFO_OK_BUTTON).Y = 330
 
         ' Interval is in milliseconds: 25 ms gives about 40 ticks a second.
         GammaTimer.Enabled = True

@@ -18,7 +18,8 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub LaunchOpensTheGameWindowWhichConnectsToTheLoginServer()
+    Public Sub LaunchOpensTheGameWindowWhichTakesTheLogin()
+        NewAccount("starter1", "secret1")
         Socket.Disconnect()
         WaitFor(Function() LoginConnections().Count = 0)
         Dim Folder As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "005_MirUnleashed", "src", "bin", "Debug"))
@@ -33,6 +34,15 @@ Public Class StartTests
                 Run("xdotool", "mousemove --window " & Window & " 510 43 click 1")
                 WaitFor(Function() LoginConnections().Count = 1 AndAlso LoginConnections()(0).CanLogin)
                 Assert.True(LoginConnections()(0).CanLogin)
+                ' The game window shows, and the ID, Tab, password and Return typed into it log in.
+                Dim Game As String = Run("timeout", "30 xdotool search --sync --onlyvisible --name ^MirGame$").Split(CChar(vbLf))(0)
+                Run("xdotool", "windowfocus --sync " & Game)
+                Run("xdotool", "type --delay 30 starter1")
+                Run("xdotool", "key Tab")
+                Run("xdotool", "type --delay 30 secret1")
+                Run("xdotool", "key Return")
+                WaitFor(Function() AccountRows("SELECT Certification FROM TBL_Account WHERE Username = @Value", "starter1")(0) <> "")
+                Assert.NotEqual("", AccountRows("SELECT Certification FROM TBL_Account WHERE Username = @Value", "starter1")(0))
             Finally
                 Client.Kill()
             End Try

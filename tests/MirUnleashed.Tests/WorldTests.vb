@@ -58,6 +58,25 @@ Public Module InWorld
         Next
     End Function
 
+    ''' <summary>
+    ''' Whether the frame draws panel I: RenderGUI's test, with the Background a game frame sets.
+    ''' </summary>
+    Public Function Shows(ByVal I As Integer) As Boolean
+        If Screen = 1 Then Background = 0
+        Return GUI(I).Exist And GUI(I).Visible And GUI(I).Screen = Screen And GUI(I).Background = Background
+    End Function
+
+    ''' <summary>
+    ''' The mouse pressed at X, Y on the game screen, or released and moved there, as the game
+    ''' window passes it on.
+    ''' </summary>
+    Public Sub Mouse(ByVal X As Integer, ByVal Y As Integer, ByVal Pressed As Boolean)
+        ButtonLastClick = 0
+        MouseButtonDown = Pressed
+        If Not Pressed Then MouseGameDown = False : DragOn = False
+        GameMouseInput(If(Pressed, MouseButtons.Left, MouseButtons.None), X, Y)
+    End Sub
+
     Public Function CountInventory() As Integer
         For Each Item As clsPlayer.ItemType In Actor.InventoryItem
             If Item.Exist Then CountInventory += 1
@@ -185,10 +204,15 @@ Public Class WorldTests
     End Sub
 
     <Fact>
-    Public Sub ChatLinesReachTheChatBox()
+    Public Sub ChatLinesReachTheChatBoxAndAreDrawn()
         Packets.SendChat("hello all")
         WaitFor(Function() ChatText.Contains(Actor.Name & ": hello all"))
-        Assert.Contains(Actor.Name & ": hello all", ChatText)
+        Dim Line As Integer = Array.IndexOf(ChatText, Actor.Name & ": hello all")
+        ' The chat panel is on the game screen, and the extended box draws the last seven lines
+        ' from 100 pixels above it.
+        Assert.True(Shows(3))
+        Assert.InRange(Line, ChatPointer - 7, ChatPointer - 1)
+        Assert.InRange(GUI(3).Y - 100, 0, 650)
     End Sub
 
     <Fact>
@@ -197,6 +221,13 @@ Public Class WorldTests
         Packets.SendClickNpc(9000)
         WaitFor(Function() GUI(8).Visible)
         Assert.StartsWith("Hello " & Actor.Name & ".", NPCChatText)
+        Assert.True(Shows(8))
+        ' Its close box.
+        Mouse(GUI(8).X + 360, GUI(8).Y + 270, True)
+        Mouse(GUI(8).X + 360, GUI(8).Y + 270, False)
+        Assert.False(GUI(8).Visible)
+        Packets.SendClickNpc(9000)
+        WaitFor(Function() GUI(8).Visible)
         Socket.SendData(EDCode.MakeOutPacket(EDCode.MakeHeader(155, 9000), EDCode.EncodeString("@exit")))
         WaitFor(Function() Not GUI(8).Visible)
         Assert.False(GUI(8).Visible)
@@ -242,6 +273,64 @@ Public Class WorldTests
         Packets.SendTakeOffItem(Sword)
         WaitFor(Function() Not (Actor.EquipItem(12).Exist And Actor.EquipItem(12).ServerIndex = Sword))
         Assert.Equal(Sword, CLng(Actor.InventoryItem(HoldingItemX, HoldingItemY).ServerIndex))
+    End Sub
+End Class
+
+Public Class WindowTests
+    Public Sub New()
+        InWorld.Enter()
+    End Sub
+
+    <Fact>
+    Public Sub BagAndCharacterWindowsWearAnItemFromTheBag()
+        Dim Sword As Long = Give("WoodenSword")
+        Dim CellX, CellY As Integer
+        For X As Integer = 0 To 5
+            For Y As Integer = 0 To 7
+                If Actor.InventoryItem(X, Y).Exist And Actor.InventoryItem(X, Y).ServerIndex = Sword Then CellX = X : CellY = Y
+            Next
+        Next
+        HoldingItem = False
+        MirInput.UseKey(New KeyEventArgs(Keys.F9))
+        MirInput.UseKey(New KeyEventArgs(Keys.F10))
+        Assert.True(Shows(11))
+        Assert.True(Shows(10))
+        ' Over the bag it comes on top; the sword's cell is pressed and the sword picked up.
+        Mouse(GUI(11).X, GUI(11).Y, False)
+        Assert.Equal(11, GUIOnTop)
+        Mouse(GUI(11).X + 19 + CellX * 38 + 19, GUI(11).Y + 71 + CellY * 38 + 19, True)
+        Dim Window As New FrmDirectX
+        Window.GetType().GetMethod("FrmDirectX_MouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window, New Object() {Window, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+        Assert.True(HoldingItem)
+        ' Then over the character window, and pressed on its weapon slot.
+        Mouse(GUI(10).X, GUI(10).Y, False)
+        Assert.Equal(10, GUIOnTop)
+        Mouse(GUI(10).X + 60, GUI(10).Y + 110, True)
+        Mouse(GUI(10).X + 60, GUI(10).Y + 110, False)
+        WaitFor(Function() Actor.EquipItem(12).Exist And Actor.EquipItem(12).ServerIndex = Sword)
+        Assert.Equal(Sword, CLng(ServerActor().Equipment(12).ItemID))
+        MirInput.UseKey(New KeyEventArgs(Keys.F9))
+        MirInput.UseKey(New KeyEventArgs(Keys.F10))
+        Assert.False(GUI(11).Visible Or GUI(10).Visible)
+        HoldingItem = True
+        HoldingItemIndex = 12
+        NewSlotX = CellX
+        NewSlotY = CellY
+        Packets.SendTakeOffItem(Sword)
+        WaitFor(Function() Not Actor.EquipItem(12).Exist)
+    End Sub
+
+    <Fact>
+    Public Sub OwnDeathKeepsTheActorsCell()
+        PlaceActor(13, 17)
+        Array.Clear(Actor.StackExist, 0, Actor.StackExist.Length)
+        Actor.StackItems = 0
+        ProcessPacket2(EDCode.MakeOutPacket(EDCode.MakeHeader(138, Actor.PlayerID, 1), EDCode.EncodeString("")))
+        Assert.Equal(PlayerActionType.Die, Actor.StackActionType(0))
+        Assert.Equal(13S, Actor.StackCordX(0))
+        Assert.Equal(17S, Actor.StackCordY(0))
+        Array.Clear(Actor.StackExist, 0, Actor.StackExist.Length)
+        Actor.StackItems = 0
     End Sub
 End Class
 
