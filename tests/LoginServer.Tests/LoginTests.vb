@@ -74,16 +74,7 @@ Public Class LoginTests
     <Fact>
     Public Sub BannedAddressIsDisconnectedAtOnce()
         WaitFor(Function() FrmMain.lblUserCount.Text = "User Count: 0")
-        BannedIPs.Add("test", "127.0.0.1")
-        Try
-            Using User As New Client(17000)
-                Assert.True(User.IsClosed())
-            End Using
-        Finally
-            BannedIPs.Remove("test")
-        End Try
-        Threading.Thread.Sleep(200)
-        Application.DoEvents()
+        VisitWhileBanned(17000, BannedIPs)
         Assert.Equal("User Count: 0", FrmMain.lblUserCount.Text)
     End Sub
 

@@ -75,16 +75,7 @@ Public Class SelCharTests
     <Fact>
     Public Sub BannedAddressIsDisconnectedAndNotCounted()
         WaitFor(Function() FrmMain.lblUserCount.Text = "User Count: 0")
-        BannedIPs.Add("test", "127.0.0.1")
-        Try
-            Using User As New Client(17100)
-                Assert.True(User.IsClosed())
-            End Using
-        Finally
-            BannedIPs.Remove("test")
-        End Try
-        Threading.Thread.Sleep(200)
-        Application.DoEvents()
+        VisitWhileBanned(17100, BannedIPs)
         Assert.Equal("User Count: 0", FrmMain.lblUserCount.Text)
     End Sub
 

@@ -47,6 +47,23 @@ Public Module ServerHost
         Next
     End Function
 
+    ''' <summary>
+    ''' Connects to Port from this machine's address while it stands in the server's banned list,
+    ''' and asserts that the server drops the connection.
+    ''' </summary>
+    Public Sub VisitWhileBanned(ByVal Port As Integer, ByVal BannedIPs As Hashtable)
+        BannedIPs.Add("test", "127.0.0.1")
+        Try
+            Using User As New Client(Port)
+                Xunit.Assert.True(User.IsClosed())
+            End Using
+        Finally
+            BannedIPs.Remove("test")
+        End Try
+        Threading.Thread.Sleep(200)
+        Application.DoEvents()
+    End Sub
+
     Public Sub WaitFor(ByVal Condition As Func(Of Boolean))
         Dim Until As Date = Now.AddSeconds(10)
         Do Until Condition() OrElse Now > Until
