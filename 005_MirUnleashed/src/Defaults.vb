@@ -421,7 +421,7 @@ Module Defaults
         GUI(HERO_SKILL_GUI).Background = 0
         GUI(HERO_SKILL_GUI).Screen = GAME_SCREEN
 
-        ' RenderGUI draws the info box whenever InfoBoxShow is set, on any screen.
+        ' RenderGUI draws the info box while InfoBoxShow is set, whatever its Exist, Visible and Screen.
         GUI(INFO_BOX_GUI).Y = 230
         GUI(INFO_BOX_GUI).X = 250
         GUI(INFO_BOX_GUI).Image = 1
