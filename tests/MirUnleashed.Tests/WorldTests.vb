@@ -77,6 +77,17 @@ Public Module InWorld
         GameMouseInput(If(Pressed, MouseButtons.Left, MouseButtons.None), X, Y)
     End Sub
 
+    ''' <summary>
+    ''' The bag cell that holds the item with this server id.
+    ''' </summary>
+    Public Sub FindInBag(ByVal ItemId As Long, ByRef CellX As Integer, ByRef CellY As Integer)
+        For X As Integer = 0 To 5
+            For Y As Integer = 0 To 7
+                If Actor.InventoryItem(X, Y).Exist And Actor.InventoryItem(X, Y).ServerIndex = ItemId Then CellX = X : CellY = Y
+            Next
+        Next
+    End Sub
+
     Public Function CountInventory() As Integer
         For Each Item As clsPlayer.ItemType In Actor.InventoryItem
             If Item.Exist Then CountInventory += 1
@@ -255,11 +266,7 @@ Public Class WorldTests
     <Fact>
     Public Sub WearingAndTakingOffMoveTheItemBetweenBagAndBody()
         Dim Sword As Long = Give("WoodenSword")
-        For X As Integer = 0 To 5
-            For Y As Integer = 0 To 7
-                If Actor.InventoryItem(X, Y).Exist And Actor.InventoryItem(X, Y).ServerIndex = Sword Then HoldingItemX = X : HoldingItemY = Y
-            Next
-        Next
+        FindInBag(Sword, HoldingItemX, HoldingItemY)
         ' As a drag from the bag onto the weapon slot leaves them.
         HoldingItem = True
         NewSlotIndex = 12
@@ -285,11 +292,7 @@ Public Class WindowTests
     Public Sub BagAndCharacterWindowsWearAnItemFromTheBag()
         Dim Sword As Long = Give("WoodenSword")
         Dim CellX, CellY As Integer
-        For X As Integer = 0 To 5
-            For Y As Integer = 0 To 7
-                If Actor.InventoryItem(X, Y).Exist And Actor.InventoryItem(X, Y).ServerIndex = Sword Then CellX = X : CellY = Y
-            Next
-        Next
+        FindInBag(Sword, CellX, CellY)
         HoldingItem = False
         MirInput.UseKey(New KeyEventArgs(Keys.F9))
         MirInput.UseKey(New KeyEventArgs(Keys.F10))
