@@ -152,9 +152,8 @@ Module modSocket
             tData = tState.Buffer
 
             If iRx = 0 Then
-                'client disconnected
+                'client disconnected (Disconnect shuts the socket down, which throws after a reset)
                 Try
-                    tState.WSocket.Shutdown(SocketShutdown.Both)
                     tState.WSocket.Close()
                     Disconnect(tState)
                     Exit Sub
@@ -198,16 +197,21 @@ Module modSocket
 
         ''' <summary>
         ''' The IP is read before Remove, since GetIP returns "" once the entry is gone; that is why
-        ''' onDisconnect receives the IP separately.
+        ''' onDisconnect receives the IP separately. A banned connection gets here from both
+        ''' EndConnection and its failed receive; only the one that removes the entry goes on.
         ''' </summary>
         Private Sub Disconnect(ByVal tState As State)
             'remove socket from the list
-            Dim IP As String = SocketList.GetIP(tState.Index)
+            Dim IP As String
+            SyncLock SocketList
+                If Not SocketList.Item(tState.Index) Is tState Then Exit Sub
+                IP = SocketList.GetIP(tState.Index)
+                SocketList.Remove((tState.Index))
+            End SyncLock
             ' Shutdown throws on a socket that is already closed or not connected, so its failure
             ' is ignored.
             Try : tState.WSocket.Shutdown(SocketShutdown.Both) : Catch : End Try
             tState.WSocket.Close()
-            SocketList.Remove((tState.Index))
 
             RaiseEvent onDisconnect(tState, IP)
         End Sub

@@ -72,6 +72,17 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub UserWhoseConnectionIsResetIsUncounted()
+        Dim Before As String = FrmMain.lblUserCount.Text
+        Using User As New Net.Sockets.TcpClient("127.0.0.1", 17000)
+            WaitFor(Function() FrmMain.lblUserCount.Text <> Before)
+            User.Client.Close(0)
+        End Using
+        WaitFor(Function() FrmMain.lblUserCount.Text = Before)
+        Assert.Equal(Before, FrmMain.lblUserCount.Text)
+    End Sub
+
+    <Fact>
     Public Sub BannedAddressIsDisconnectedAtOnce()
         WaitFor(Function() FrmMain.lblUserCount.Text = "User Count: 0")
         VisitWhileBanned(17000, BannedIPs)

@@ -48,15 +48,17 @@ Public Module ServerHost
     End Function
 
     ''' <summary>
-    ''' Connects to Port from this machine's address while it stands in the server's banned list,
-    ''' and asserts that the server drops the connection.
+    ''' Connects to Port 20 times from this machine's address while it stands in the server's banned
+    ''' list, and asserts that the server drops each connection.
     ''' </summary>
     Public Sub VisitWhileBanned(ByVal Port As Integer, ByVal BannedIPs As Hashtable)
         BannedIPs.Add("test", "127.0.0.1")
         Try
-            Using User As New Client(Port)
-                Xunit.Assert.True(User.IsClosed())
-            End Using
+            For Visit As Integer = 1 To 20
+                Using User As New Client(Port)
+                    Xunit.Assert.True(User.IsClosed())
+                End Using
+            Next
         Finally
             BannedIPs.Remove("test")
         End Try
