@@ -152,9 +152,8 @@ Module modSocket
             tData = tState.Buffer
 
             If iRx = 0 Then
-                'client disconnected (Disconnect shuts the socket down, which throws after a reset)
+                'client disconnected; Disconnect shuts the socket down (ignoring the throw after a reset) and closes it
                 Try
-                    tState.WSocket.Close()
                     Disconnect(tState)
                     Exit Sub
                 Catch ex As Exception
