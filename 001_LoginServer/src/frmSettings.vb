@@ -24,16 +24,25 @@ Public Class frmSettings
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        ' CInt raises an error on empty or non-numeric text, so the ports are read before Config
+        ' is changed. It rounds decimals, so "6900.5" becomes 6900.
+        Dim nLoginPort, nSelChrPort, nGamePort As Integer
+        Try
+            nLoginPort = CInt(txtLoginPort.Text)
+            nSelChrPort = CInt(txtSelCharPort.Text)
+            nGamePort = CInt(txtGameServerPort.Text)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            MsgBox("Ports must be whole numbers.")
+            Exit Sub
+        End Try
         Config.ServerName = txtServerName.Text
         Config.LoginIP = txtLoginIP.Text
-        ' CInt raises an error on empty or non-numeric text, which leaves the fields above already
-        ' changed in Config but unsaved. It rounds decimals, so "6900.5" becomes 6900.
-        Config.LoginPort = CInt(txtLoginPort.Text)
+        Config.LoginPort = nLoginPort
         Config.LogDir = txtLogDir.Text
         Config.SelChrIP = txtSelCharIP.Text
-        Config.SelChrPort = CInt(txtSelCharPort.Text)
+        Config.SelChrPort = nSelChrPort
         Config.GameIP = txtGameServerIP.Text
-        Config.GamePort = CInt(txtGameServerPort.Text)
+        Config.GamePort = nGamePort
         Config.SQLIP = txtSQLIP.Text
         Config.SQLLogin = txtSQLLogin.Text
         Config.SQLPass = txtSQLPassword.Text
