@@ -114,6 +114,7 @@ Module modMainServer
         Dim ID As String
         Dim Password As String
         Dim Splitt() As String = Split(Temp, "/")
+        If UBound(Splitt) < 1 Then Exit Sub
         ID = Splitt(0)
         Password = Splitt(1)
 
@@ -166,7 +167,10 @@ Module modMainServer
         Select Case Temp
             Case Config.ServerName
                 If IsValidString(Temp) Then Exit Sub
-                If Not UserList.Contains(State.Index) Then Socket.EndConnection(State.Index)
+                If Not UserList.Contains(State.Index) Then
+                    Socket.EndConnection(State.Index)
+                    Exit Sub
+                End If
                 UsedUser = UserList(State.Index)
                 Packets.SendGoSelChar(State.Index, UsedUser.Cert)
             Case Else
@@ -220,25 +224,33 @@ Module modMainServer
             Log("New Account", Socket.SocketList.GetIP(State.Index) & " created a new account: " & Temp.LoginID)
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message)
+            AddLog("SQL", ex.Message)
+            Packets.SendNewIDFail(State.Index, 2)
         End Try
 
     End Sub
 
     Public Sub ChangePassword(ByVal Packet As String, ByVal State As modSocket.State)
+        If Not State.CanLogin Then
+            Socket.EndConnection(State.Index)
+            Exit Sub
+        End If
+
         Dim Temp As ChgPass = DecodeChgPassBuffer(EDCode.DecodePacketBody(Packet))
 
         Temp.OldPassword = GenerateHash(Temp.OldPassword)
         Temp.NewPassword = GenerateHash(Temp.NewPassword)
 
+        If CheckLocked(Temp.LoginID) Then
+            Packets.SendChangePassFail(State.Index, 1)
+            Exit Sub
+        End If
         If CheckLogin(Temp.LoginID, Temp.OldPassword) Then
-            If CheckLocked(Temp.LoginID) Then
-                Packets.SendChangePassFail(State.Index, 1)
-                Exit Sub
-            End If
             UpdatePassword(Temp.LoginID, Temp.NewPassword)
             Packets.SendChangePassOk(State.Index)
         Else
+            Inc_Lock_Count(Temp.LoginID)
+            Do_Lock(Temp.LoginID)
             Packets.SendChangePassFail(State.Index, 0)
             Exit Sub
         End If
@@ -282,7 +294,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -304,7 +316,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -327,7 +339,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -351,7 +363,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -367,7 +379,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -383,7 +395,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -399,7 +411,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -419,7 +431,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -438,7 +450,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -460,7 +472,7 @@ Module modMainServer
             MessageBox.Show(ex.Message)
         End Try
 
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing
@@ -490,7 +502,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        sqlDataReader.Close()
+        If sqlDataReader IsNot Nothing Then sqlDataReader.Close()
         sqlCommand.Dispose()
         sqlDataReader = Nothing
         sqlCommand = Nothing

@@ -188,6 +188,14 @@ Public Class LoginTests
             Execute("UPDATE TBL_Account SET Locked = 1, Locked_Time = datetime('now','localtime') WHERE Username = @ID", "player6")
             User.Send(108, "player6" & vbTab & "new6" & vbTab & "newer6")
             Assert.Equal(1L, User.Receive().Recog)
+            ' Wrong old passwords count towards the lock, as wrong logins do: the fourth locks.
+            Execute("UPDATE TBL_Account SET Locked = 0, Locked_Count = 0 WHERE Username = @ID", "player6")
+            For Guess As Integer = 1 To 4
+                User.Send(108, "player6" & vbTab & "guess" & Guess & vbTab & "newer6")
+                Assert.Equal(0L, User.Receive().Recog)
+            Next
+            User.Send(108, "player6" & vbTab & "new6" & vbTab & "newer6")
+            Assert.Equal(1L, User.Receive().Recog)
         End Using
     End Sub
 
