@@ -89,7 +89,7 @@ ende:
             ' trailing backslash so file names can be appended to it directly.
             t.Close()
 			'end marker found, we have to be done or error occured, continue
-            If Not LogDir.EndsWith("\") Then LogDir &= "\"
+            If LogDir IsNot Nothing AndAlso Not LogDir.EndsWith("\") Then LogDir &= "\"
         End Sub
     End Class
 End Module
