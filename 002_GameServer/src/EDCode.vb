@@ -133,6 +133,7 @@ Module EDCode
                     nDestPos = nDestPos + 1
                 Else
                     Result = Result & Chr(cBits + 40)
+                    Result = Result & Chr(cRest + 40)
                     nDestPos = nDestPos + 1
                 End If
                 nLeft = 0
