@@ -51,9 +51,9 @@ End Class
 Module modItem
 
     Public Sub LoadItemStatList()
+        Dim dr As SqlClient.SqlDataReader = Nothing
+        Dim cmd As SqlClient.SqlCommand = Nothing
         Try
-            Dim dr As SqlClient.SqlDataReader
-            Dim cmd As SqlClient.SqlCommand
             Dim sSQLCode As String
             Dim tItem As clsItem
             ' Rows come in Index order. Because both lists keep the first entry for a key, a name
@@ -120,6 +120,9 @@ Module modItem
             ' The error is shown and not rethrown, so startup continues with whatever items were
             ' loaded.
             MessageBox.Show("Reading ItemStats Failed." & vbNewLine & ex.Message)
+        Finally
+            If dr IsNot Nothing Then dr.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
         End Try
     End Sub
 End Module
