@@ -375,7 +375,7 @@ Module modMonster
                             If (LastHit + (mobStats.AttackSpeed * 10000)) < Now.Ticks Then
                                 Dir = FaceTarget(New Point(tMonster.X, tMonster.Y), New Point(X, Y))
                                 Dim tHit As Boolean = False
-                                Dim tDamage As Short
+                                Dim tDamage As Short = GetDamage(mobStats.DC, mobStats.MaxDC, 0)
                                 If mobStats.Accuracy > Rand(0, tMobStats.Agility) Then tHit = True
                                 If tMonster.HP <= 0 Then tDamage = 0 : tHit = False
                                 If tHit = False Then tDamage = 0
@@ -699,6 +699,7 @@ Module modMonster
                             If CanWalk(New Point(X, Y), Map) = False Then AvoidDir = True Else Avoiding = True : Exit While
                     End Select
                 End While
+                If Not Avoiding Then X = OldX : Y = OldY : Exit Sub
 
                 ' The facing is taken from the original tile to the chosen one.
                 LastX = OldX
@@ -904,11 +905,11 @@ Module modMonster
     ''' file. Any error shows a message box and stops reading the remaining rows.
     ''' </summary>
     Public Sub LoadMonsterStats()
+        Dim tMySQLReader As SqlClient.SqlDataReader = Nothing
         Try
             Dim tSQL As String = "Select * From TBL_Monster"
 
             Dim tMySQLComm As New SqlClient.SqlCommand(tSQL, SqlConnDB)
-            Dim tMySQLReader As SqlClient.SqlDataReader
 
             tMySQLReader = tMySQLComm.ExecuteReader()
 
@@ -956,6 +957,7 @@ Module modMonster
             tMySQLReader = Nothing
             tMySQLComm = Nothing
         Catch ex As Exception
+            If tMySQLReader IsNot Nothing Then tMySQLReader.Close()
             MessageBox.Show("Reading Monsters stats failed." & vbNewLine & ex.Message)
         End Try
     End Sub
@@ -966,11 +968,11 @@ Module modMonster
     ''' Each row makes Amount monsters, each at its own random spot within Range of X, Y.
     ''' </summary>
     Public Sub LoadSpawnTable()
+        Dim tMySQLReader As SqlClient.SqlDataReader = Nothing
         Try
             Dim tSQL As String = "Select * From TBL_Mongen"
 
             Dim tMySQLComm As New SqlClient.SqlCommand(tSQL, SqlConnDB)
-            Dim tMySQLReader As SqlClient.SqlDataReader
 
             tMySQLReader = tMySQLComm.ExecuteReader()
 
@@ -1007,6 +1009,7 @@ Module modMonster
             tMySQLReader = Nothing
             tMySQLComm = Nothing
         Catch ex As Exception
+            If tMySQLReader IsNot Nothing Then tMySQLReader.Close()
             MessageBox.Show("reading mobspawn failed." & vbNewLine & ex.Message)
         End Try
     End Sub
@@ -1038,6 +1041,7 @@ Module modMonster
                 End With
                 aStr2 = tReader2.ReadLine()
             End While
+            tReader2.Close()
 
             ' DropItems has exactly DropItemCount slots, and DoDrops loops by that count.
             tMonsterDrops.DropItems = New clsDropItems(tMonsterDrops.DropItemCount - 1) {}
@@ -1059,6 +1063,7 @@ Module modMonster
                 End If
                 aStr = tReader.ReadLine()
             Next
+            tReader.Close()
 
             ' Errors are swallowed, and the entry is added only after every line has been read. A
             ' file that fails to read therefore leaves the monster with no drop list. A second
@@ -1087,12 +1092,13 @@ Module modMonster
             While Count < 50 And Found = False
                 tX = Rand(P.X - (Range \ 2), P.X + (Range \ 2))
                 tY = Rand(P.Y - (Range \ 2), P.Y + (Range \ 2))
-                If tMap.MapSize.Width > tX And tMap.MapSize.Height > tY Then
+                If tX >= 0 And tY >= 0 And tMap.MapSize.Width > tX And tMap.MapSize.Height > tY Then
                     If tMap.MapFlags(tX, tY) = True Then Found = True
                 End If
                 Count += 1
             End While
 
+            If Not Found Then Return New Point(0, 0)
             Return New Point(tX, tY)
         Else
             Return New Point(0, 0)
