@@ -524,7 +524,7 @@ Module modGame
                     Quantity = "1"
                     ItemName = Message
                 Else
-                    ItemName = Message.Replace(Quantity, "")
+                    ItemName = Message.Substring(0, Message.Length - Quantity.Length)
                     ItemName = ItemName.TrimEnd(" ")
                 End If
                 Call GMCommands.MakeItem(ItemName, Quantity, Player, "GM-Make-Item")
@@ -758,7 +758,7 @@ Module modGame
             Dim Damage As Short = DC + Rand(0, AddDamage)
             ' With negative luck the roll above is always made, and a 0 here replaces it with the
             ' bare DC. Luck -4 rolls Rand(0, 6), and Luck -10 or lower rolls Rand(0, 0).
-            If Rand(0, 10 - Math.Max(0, -1 * Luck)) = 0 Then
+            If Rand(0, 10 - Math.Min(10, -1 * Luck)) = 0 Then
                 Return DC
             End If
             Return Damage
@@ -848,6 +848,7 @@ Module modGame
     ''' </summary>
     Public Function CanItemDrop(ByVal P As Point, ByVal Map As String, ByVal Layer As Byte) As Boolean
         Dim tMap As Map = Maps(Map)
+        If P.X < 0 Or P.Y < 0 Or P.X >= tMap.MapSize.Width Or P.Y >= tMap.MapSize.Height Then Return False
         'Checks for item in target tile on that layer
         If tMap.Drops.Contains(P.X & "/" & P.Y & "/" & Layer) = True Then
             Return False
