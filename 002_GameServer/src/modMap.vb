@@ -114,6 +114,9 @@ Public Module modMap
             MySQLcommand = Nothing
         Catch ex As Exception
             AddLog("Maps", "Error loading maps.")
+        Finally
+            If Reader IsNot Nothing Then Reader.Close()
+            If MySQLcommand IsNot Nothing Then MySQLcommand.Dispose()
         End Try
     End Sub
 
@@ -206,6 +209,9 @@ Public Module modMap
             MySQLcommand = Nothing
         Catch ex As Exception
             AddLog("Maps", "Loading doors error.")
+        Finally
+            If Reader IsNot Nothing Then Reader.Close()
+            If MySQLcommand IsNot Nothing Then MySQLcommand.Dispose()
         End Try
     End Sub
 #End Region
