@@ -33,6 +33,7 @@ Module modFileFormat
                 tImageFile = New clsImages.ImageFiles
                 ImageTemp = New Bitmap(Images.Image(A))
                 tImage = ImageConverter.ConvertTo(ImageTemp, GetType(Byte()))
+                ImageTemp.Dispose()
                 tImageFile.File = tImage
                 Images.ImageFile(A) = tImageFile
                 C = C + tImage.Length
