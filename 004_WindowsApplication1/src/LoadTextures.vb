@@ -195,6 +195,7 @@ Module LoadTextures
     End Function
     Public Sub SetLibraryDetails(ByVal LibraryType As Integer, ByVal ObjectsExtra As Integer, ByVal Filename As String)
         ' A LibraryType outside 0 to 11 changes nothing, so the previous index stays active.
+        If LibraryType >= 1 And LibraryType <= 11 Then Library.CurrentLibraryName = ""
         Select Case LibraryType
             Case 0
                 ' Type 0 has a single shared slot and re-reads the index whenever the base name
@@ -448,7 +449,7 @@ Module LoadTextures
                 BigTextureWidth(ImageNumber) = Width
             Case 2 To 2
                 SmallTextureHeight(ImageNumber) = Height
-                SmallTextureHeight(ImageNumber) = Width
+                SmallTextureWidth(ImageNumber) = Width
             Case 3 To 3
                 ObjectTextureHeight(ImageNumber, ObjectsExtra) = Height
                 ObjectTextureWidth(ImageNumber, ObjectsExtra) = Width
