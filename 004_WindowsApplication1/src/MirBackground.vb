@@ -30,8 +30,8 @@ Module MirBackground
             ' reset.
             D3D.RenderState.AlphaBlendEnable = True
 
-            D3D.RenderState.SourceBlend = Direct3D.Blend.BothInvSourceAlpha
-            D3D.RenderState.DestinationBlend = Direct3D.Blend.InvSourceAlpha
+            D3D.RenderState.SourceBlend = Direct3D.Blend.BlendFactor
+            D3D.RenderState.DestinationBlend = Direct3D.Blend.InvBlendFactor
 
             D3D.RenderState.BlendOperation = Direct3D.BlendOperation.Add
 
