@@ -66,6 +66,7 @@ Module MirGUI
                     If Not Actor.MaxHP = 0 Then SrcRect.Width = (180 * (Actor.HP / Actor.MaxHP))
                     SrcRect.Height = 14
                 ElseIf Image = 7 Then
+                    SrcRect.Width = 0
                     If Not Actor.MaxMP = 0 Then SrcRect.Width = (180 * (Actor.MP / Actor.MaxMP))
                     SrcRect.Height = 14
                 Else
