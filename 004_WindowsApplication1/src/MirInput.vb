@@ -146,6 +146,7 @@ Module MirInput
 
         If MouseGameDown = True Then Exit Function
         Dim i As Integer
+        Dim DragStarted As Integer = -1
         For i = 0 To 50
             If GUI(i).Exist = True And GUI(i).Visible = True And GUI(i).Screen = Screen Then
                 If GUI(i).Dragable = True And GUI(i).DragOn = True And MouseButtonType = MouseButtons.Left And GUI(i).Visible = True Then
@@ -167,6 +168,8 @@ Module MirInput
                                 GUI(i).DragX = GUI(i).X - CursorX
                                 GUI(i).DragY = GUI(i).Y - CursorY
 
+                                If DragStarted >= 0 Then GUI(DragStarted).DragOn = False
+                                DragStarted = i
                                 GUI(i).DragOn = True
                             End If
                         End If
@@ -317,7 +320,7 @@ Module MirInput
             End If
         ElseIf X >= 736 And Y >= 531 And X <= 776 And Y <= 543 Then
             LoginSelText = 3
-            If MouseButtonDown = True And Date.Now.Ticks > ButtonLastClick + 500 Then
+            If MouseButtonDown = True And Date.Now.Ticks > ButtonLastClick + 5000000 Then
                 ButtonLastClick = Date.Now.Ticks
                 Login(LoginInput, PasswordInput)
             End If
@@ -361,7 +364,7 @@ Module MirInput
                     PasswordInput = Mid(PasswordInput, 1, Len(PasswordInput) - 1)
                 ElseIf E.KeyCode = Keys.Tab And ChangeBackMode = False Then
                     If SelectBox = 1 Then SelectBox = 0 Else SelectBox = 1
-                ElseIf E.KeyCode = Keys.Enter And InfoBoxShow = False And Date.Now.Ticks > ButtonLastClick + 500 Then
+                ElseIf E.KeyCode = Keys.Enter And InfoBoxShow = False And Date.Now.Ticks > ButtonLastClick + 5000000 Then
                     ButtonLastClick = Date.Now.Ticks
                     Login(LoginInput, PasswordInput)
                 ElseIf E.KeyCode = Keys.Enter And InfoBoxShow = True Then
