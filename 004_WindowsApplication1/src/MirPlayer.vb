@@ -128,6 +128,8 @@ Module MirPlayer
     Public Sub ProcessPlayerChangeDirection(ByVal PlayerServerIndex As Integer, ByVal Direction As Integer)
         If PlayerServerIndex = Actor.PlayerID Then
             Actor.Dir = Direction
+        Else
+            Player(PlayerGameIndex(PlayerServerIndex)).Dir = Direction
         End If
     End Sub
     Public Sub ProcessPlayerMove(ByVal PlayerServerIndex As Integer, ByVal Direction As Integer, ByVal MoveType As Integer, ByVal RealCordX As Integer, ByVal RealCordY As Integer)
@@ -289,6 +291,7 @@ Module MirPlayer
                         Actor.StackMoveType(I) = Actor.StackMoveType(I + 1)
                         Actor.StackExist(I) = Actor.StackExist(I + 1)
                     Next I
+                    Actor.StackExist(5) = False
                 End If
             Else
                 Actor.Animation = 0
@@ -346,6 +349,7 @@ Module MirPlayer
                         Player(Index).StackMoveType(I) = Player(Index).StackMoveType(I + 1)
                         Player(Index).StackExist(I) = Player(Index).StackExist(I + 1)
                     Next I
+                    Player(Index).StackExist(5) = False
                 End If
             Else
                 Player(Index).Animation = 0
