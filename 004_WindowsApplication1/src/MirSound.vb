@@ -56,7 +56,9 @@ Module MirSound
                 If SoundBuffer(I) Is Nothing Then
                     ' FileShare.Read lets several slots open the same wav at once. A missing file
                     ' throws here.
-                    SoundBuffer(I) = New SecondaryBuffer(New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.Read), DS)
+                    Using FS As New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.Read)
+                        SoundBuffer(I) = New SecondaryBuffer(FS, DS)
+                    End Using
                     SoundBuffer(I).Play(0, BufferPlayFlags.Default)
                     Exit Sub
                 End If
@@ -66,12 +68,14 @@ Module MirSound
             ' passes run and drop every reference, so the retry lands in slot 0.
             If SoundBuffer(50) Is Nothing = False Then
                 For X = 0 To 25
+                    If SoundBuffer(X) IsNot Nothing Then SoundBuffer(X).Dispose()
                     SoundBuffer(X) = Nothing
                 Next X
             End If
 
             If SoundBuffer(50) Is Nothing = False Then
                 For X = 25 To 50
+                    If SoundBuffer(X) IsNot Nothing Then SoundBuffer(X).Dispose()
                     SoundBuffer(X) = Nothing
                 Next X
             End If
