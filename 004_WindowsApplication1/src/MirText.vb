@@ -253,7 +253,7 @@ Module MirText
             If Background = 3 Then
                 DrawNoticeText()
             ElseIf Background = 1 Then
-                TextWidth = FindTextWidth(Config.ServerName, TempText.Size7.SystemBold)
+                TextWidth = FindTextWidth(Config.ServerName, TempText.Size8.SystemBold)
                 ' The server name is centred on x 406. A width of 100 starts it at 356.
                 TempText.Size8.D3DBold.DrawText(GameSprite, Config.ServerName, 406 - (TextWidth / 2), 6, Color.FromArgb(255, 255, 255))
                 CharSelNew()
