@@ -18,9 +18,9 @@ Module modClient
         If sPacket.Contains(":/") Then
             Dim tret As Integer = 0
             Dim tSplitData As String
-            ' At most ten pieces are split out of one buffer. A "failure" token ends the loop
-            ' early, and anything past the tenth piece is not passed on.
-            For i As Integer = 0 To 9
+            ' Pieces are split out of the buffer one by one until a "failure" token ends the
+            ' loop.
+            Do
                 tSplitData = LoadTextures.GetTok(sPacket, tret, ":/")
                 If tSplitData = "failure" Then
                     Exit Sub
@@ -31,7 +31,7 @@ Module modClient
                     Socket.SplitDataSend(tSplitData)
                     tret += 1
                 End If
-            Next
+            Loop
         Else
             Dim Msg As EDCode.Header = EDCode.DecodePacketHeader(sPacket)
 
@@ -142,6 +142,22 @@ Module modClient
             LoadMusic(MusicWhich.Login, "Log-in-long2")
             Background = 0
             LoginScene = False
+        ElseIf SelCharScene = True Then
+            SelCharScene = False
+            ' Login Successful! Lets go to the server etc..
+            Screen = 0
+            Background = 1
+            ' Set up music
+            StopMusic(MusicWhich.Login)
+            LoadMusic(MusicWhich.SelChar, "sellect-loop2")
+            ShowMessage("Welcome to MIR Unleashed! MIR Unleashed was created by Jamie Sample and" & vbNewLine _
+                        & "Robin Example. You are currently playing on server: '" & Config.ServerName & "'.", MessageStyle.OkOnly)
+            Packets.SendQueryChar(Actor.Username, Actor.Password, Actor.Certification)
+        ElseIf PlayScene = True Then
+            PlayScene = False
+            StopMusic(MusicWhich.SelChar)
+            ' goes to GoGame
+            Packets.SendRequestNotice()
         End If
     End Sub
 
@@ -364,25 +380,9 @@ Module modClient
         Socket.Disconnect()
         Socket.RemoteHost = SelChrIP
         Socket.RemotePort = SelChrPort
+        ' The character query is sent from Socket_onConnect once the connection is made.
+        SelCharScene = True
         Socket.Connect()
-        ' The calling thread blocks for one second and then reads Connected once. A connect that
-        ' takes longer than that is reported as closed.
-        System.Threading.Thread.Sleep(1000)
-
-        ' Did we connect?
-        If Socket.Connected Then
-            ' Login Successful! Lets go to the server etc..
-            Screen = 0
-            Background = 1
-            ' Set up music
-            StopMusic(MusicWhich.Login)
-            LoadMusic(MusicWhich.SelChar, "sellect-loop2")
-            ShowMessage("Welcome to MIR Unleashed! MIR Unleashed was created by Jamie Sample and" & vbNewLine _
-                        & "Robin Example. You are currently playing on server: '" & Config.ServerName & "'.", MessageStyle.OkOnly)
-            Packets.SendQueryChar(Actor.Username, Actor.Password, Actor.Certification)
-        Else
-            ShowMessage("Connection Closed...", MessageStyle.OkOnly)
-        End If
     End Sub
 
     Public Sub ProcessGotChars(ByVal Packet As String)
@@ -454,6 +454,7 @@ Module modClient
             Actor.Character1.Job = CharNewClass
             CharNewInput = ""
             CharNewSelect = 0
+            Actor.CharCount += 1
             ' Do we have a character
             If Not Actor.Character1.Name = "" Then
                 UpdateNewChar(Actor.Character1.Job, Actor.Character1.Gender, 0, True)
@@ -466,6 +467,7 @@ Module modClient
             Actor.Character2.Job = CharNewClass
             CharNewInput = ""
             CharNewSelect = 1
+            Actor.CharCount += 1
             ShowMessage("Player successfully created.", MessageStyle.OkOnly)
             ' Do we have a character
             If Not Actor.Character2.Name = "" Then
@@ -520,7 +522,7 @@ Module modClient
 
     Public Sub ProcessStartPlay(ByVal Packet As String)
         ' The body is "ip/port" for the game server, and it is reached with the same
-        ' reconnect-and-wait steps as ProcessGoSelChar.
+        ' reconnect steps as ProcessGoSelChar.
         Packet = EDCode.DecodePacketBody(Packet)
         ' Gets the info
         Config.GameIP = LoadTextures.GetTok(Packet, 0, "/")
@@ -532,17 +534,9 @@ Module modClient
         Socket.Disconnect()
         Socket.RemoteHost = GameIP
         Socket.RemotePort = GamePort
+        ' The notice is requested from Socket_onConnect once the connection is made.
+        PlayScene = True
         Socket.Connect()
-        System.Threading.Thread.Sleep(1000)
-
-        ' Did we connect?
-        If Socket.Connected Then
-            StopMusic(MusicWhich.SelChar)
-            ' goes to GoGame
-            Packets.SendRequestNotice()
-        Else
-            ShowMessage("Connection Closed...", MessageStyle.OkOnly)
-        End If
     End Sub
 
     Public Sub ProcessNotice(ByVal Packet As String)
