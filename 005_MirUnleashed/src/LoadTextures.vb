@@ -69,8 +69,8 @@ Module LoadTextures
     Public WeaponReturnOffsetX(100000) As Integer
     Public WeaponReturnOffsetY(100000) As Integer
 
-    Public MinimapReturnWidth(1000) As Integer
-    Public MinimapReturnHeight(1000) As Integer
+    Public MinimapReturnWidth(10000) As Integer
+    Public MinimapReturnHeight(10000) As Integer
     Public MinimapReturnOffsetX(10000) As Integer
     Public MinimapReturnOffsetY(10000) As Integer
 
@@ -357,8 +357,8 @@ Module LoadTextures
     End Function
 
     ''' <summary>
-    ''' LibraryDetails holds the whole .gix text. CurrentLibraryName is read and written only for
-    ''' the general slot, type 0.
+    ''' LibraryDetails holds the whole .gix text. CurrentLibraryName is read and set only for
+    ''' the general slot, type 0, and is cleared when another type replaces that text.
     ''' </summary>
     Private Structure strctLibrary
         Public LibraryDetails As String
@@ -374,6 +374,7 @@ Module LoadTextures
     Sub SetLibraryDetails(ByVal LibraryType As Integer, ByVal ObjectsExtra As Integer, ByVal Filename As String)
         Dim LibraryDetailsByte() As Byte
         Dim LibraryDetailsStream As System.IO.FileStream
+        If LibraryType <> 0 Then Library.CurrentLibraryName = ""
         Select Case LibraryType
             ' Type 0 is the only slot that reloads when the file name changes, and it holds one
             ' index at a time.
@@ -735,7 +736,7 @@ Module LoadTextures
                 BigTextureWidth(ImageNumber) = Width
             Case 2 'Small Tiles
                 SmallTextureHeight(ImageNumber) = Height
-                SmallTextureHeight(ImageNumber) = Width
+                SmallTextureWidth(ImageNumber) = Width
             Case 3 'Objects
                 ' Objects are indexed by image first and ObjectsExtra second, the reverse of the
                 ' monster and magic arrays.
