@@ -338,6 +338,10 @@ Module MirButtons
                             ButtonLastClick = Now.Ticks
                         End If
                         bImage += 1
+                        If GUIButtonTextureLoaded(bImage) = False Then
+                            GUIButtonTextureLoaded(bImage) = True
+                            GUIButtonTexture(bImage) = LoadTextures.LoadTextureFromFile("Buttons1.gil", bImage + 1, 9, 0, True)
+                        End If
 
                         If GUIButtonTextureLoaded(bImage) Then GameSprite.Draw(GUIButtonTexture(bImage), System.Drawing.Rectangle.Empty, New Microsoft.DirectX.Vector3(0.0F, 0.0F, 0.0F), New Microsoft.DirectX.Vector3(ButtonX, ButtonY, 0.0F), System.Drawing.Color.White)
                     End If
@@ -378,7 +382,7 @@ Module MirButtons
                 Dim ButtonX As Integer = GUI(20).X + 24 + tX
                 Dim ButtonY As Integer = GUI(20).Y + 64 + tY
                 GameSprite.Draw(HeroSkillTexture(i * 2), System.Drawing.Rectangle.Empty, New Microsoft.DirectX.Vector3(0.0F, 0.0F, 0.0F), New Microsoft.DirectX.Vector3(ButtonX, ButtonY, 0.0F), System.Drawing.Color.White)
-            ElseIf (Actor.HeroSkillPoints = 0 And GUI(20).Visible = True) Or (Actor.HeroSkils(i).Level * 3 >= Actor.Level) Then
+            ElseIf GUI(20).Visible = True And (Actor.HeroSkillPoints = 0 Or Actor.HeroSkils(i).Level * 3 >= Actor.Level) Then
                 If HeroSkillTextureLoaded(i * 2 + 1) = False Then
                     HeroSkillTextureLoaded(i * 2 + 1) = True
                     HeroSkillTexture(i * 2 + 1) = LoadTextures.LoadTextureFromFile("Buttons3.gil", i * 2 + 1 + 1, 18, 0, False)
