@@ -318,6 +318,11 @@ NextIndex:
                 Variables.GUI(4).X = 77
             End If
 
+            If I = 4 Then
+                PosX = Variables.GUI(4).X
+                PosY = Variables.GUI(4).Y
+            End If
+
             If I = 10 Then
                 If Variables.Actor.Gender = clsPlayer.Genders.Male Then
                     Variables.GUI(10).Image = 13
