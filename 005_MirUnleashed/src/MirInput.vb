@@ -893,7 +893,7 @@ Module MirInput
 
                 If Actor.HeroSkils(8).Level > 0 Then TextOverlayText(0) = TextOverlayText(0) & " - Level " & Actor.HeroSkils(8).Level
 
-            Else
+            ElseIf CursorX >= GUI(20).X And CursorY >= GUI(20).Y And CursorX <= GUI(20).X + GUI(20).Width And CursorY <= GUI(20).Y + GUI(20).Height Then
                 ' Over GUI(20) but outside every cell, TextOverlay is cleared, including a value
                 ' set by the equipment section above.
                 TextOverlay = False
@@ -1542,7 +1542,7 @@ Module MirInput
         End If
         If X >= 736 And Y >= 531 And X <= 776 And Y <= 543 Then
             LoginSelText = 3
-            If MouseButtonDown = True And Date.Now.Ticks > ButtonLastClick + 500 Then
+            If MouseButtonDown = True And Date.Now.Ticks > ButtonLastClick + 5000000 Then
                 ButtonLastClick = Date.Now.Ticks
                 Login(LoginInput, PasswordInput)
             End If
@@ -1625,7 +1625,7 @@ Module MirInput
 
                             ' This Enter case and the Case 13 below are kept apart by InfoBoxShow,
                             ' so one key press never both logs in and closes the box.
-                            Case Windows.Forms.Keys.Enter And Not InfoBoxShow And Date.Now.Ticks > ButtonLastClick + 500
+                            Case Windows.Forms.Keys.Enter And Not InfoBoxShow And Date.Now.Ticks > ButtonLastClick + 5000000
                                 ButtonLastClick = Date.Now.Ticks
                                 Login(LoginInput, PasswordInput)
                             ' 13 is the value of Keys.Enter. While an info box is shown, Enter
@@ -1929,10 +1929,10 @@ Module MirInput
                         Case Windows.Forms.Keys.Home And ShiftDown
 
                             InputChatSelected = True
-                        Case Windows.Forms.Keys.C And CtrlDown And InputChatSelected
+                        Case Windows.Forms.Keys.C And CtrlDown And InputChatSelected And Not Len(InputChat) = 0
 
                             Clipboard.SetText(InputChat)
-                        Case Windows.Forms.Keys.X And CtrlDown And InputChatSelected
+                        Case Windows.Forms.Keys.X And CtrlDown And InputChatSelected And Not Len(InputChat) = 0
 
                             Clipboard.SetText(InputChat)
 
