@@ -1701,8 +1701,8 @@ Module MirItems
     ''' arguments are positional, so their order must match the caller's: the MC pair comes before
     ''' the SC pair, Durability before DurabilityMax, and PoisonEvasion through HandsWeight come
     ''' after Inten. There is no check for an item already holding this ServerIndex, so a repeated
-    ''' add fills a second cell. If all 48 cells are occupied, EmptySlotX and EmptySlotY keep their
-    ''' default of 0, and the item is written over cell (0, 0).
+    ''' add fills a second cell. If all 48 cells are occupied, the item is not stored and no cell
+    ''' is changed.
     ''' </summary>
     Public Sub AddInventoryItem(ByVal Look As Integer, ByVal ServerIndex As Integer, ByVal Name As String, ByVal ItemType As Short, ByVal Shape As Short, ByVal MinAC As Short, ByVal MaxAC As Short, ByVal MinMAC As Short, ByVal MaxMAC As Short, ByVal MinDC As Short, ByVal MaxDC As Short, ByVal MinMC As Short, ByVal MaxMC As Short, ByVal MinSC As Short, ByVal MaxSC As Short, ByVal Luck As Short, ByVal NeededClass As Short, ByVal Accuracy As Short, ByVal LevelReq As Short, ByVal SCReq As Short, ByVal MCReq As Short, ByVal DCReq As Short, ByVal Weight As Short, ByVal Durability As Integer, ByVal DurabilityMax As Integer, ByVal Holy As Short, ByVal MP As Short, ByVal MPRegen As Short, ByVal HP As Short, ByVal HPRegen As Short, ByVal AttackSpeed As Short, ByVal HPLeech As Short, ByVal MPLeech As Short, ByVal Agility As Short, ByVal BagWeight As Short, ByVal Inten As Short, ByVal PoisonEvasion As Short, ByVal MagicEvasion As Short, ByVal PoisonRecovery As Short, ByVal HandsWeight As Short)
         'add item into inventory
@@ -1727,6 +1727,7 @@ Module MirItems
                 End If
             Next
         Next Y
+        If Actor.InventoryItem(EmptySlotX, EmptySlotY).Exist = True Then Exit Sub
         'add item to free slot
         Actor.InventoryItem(EmptySlotX, EmptySlotY).Exist = True
         Actor.InventoryItem(EmptySlotX, EmptySlotY).Look = Look
