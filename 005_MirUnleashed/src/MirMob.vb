@@ -321,7 +321,7 @@ Module MirMob
                 Call MobSound(5, Index)
             End If
             If Mob(Index).StackActionType(0) = Modenums.PlayerActionType.Move Then AddTilePlayerCollsion(Mob(Index).X, Mob(Index).Y)
-            ' Shifts slots 1 to 15 down by one, and slot 15 keeps its values. With StackItems
+            ' Shifts slots 1 to 15 down by one, and slot 15 is marked free. With StackItems
             ' reduced, the next queued action lands in the slot just vacated.
             For ID = 0 To 14
                 Mob(Index).StackCordX(ID) = Mob(Index).StackCordX(ID + 1)
@@ -330,6 +330,7 @@ Module MirMob
                 Mob(Index).StackExist(ID) = Mob(Index).StackExist(ID + 1)
                 Mob(Index).StackActionType(ID) = Mob(Index).StackActionType(ID + 1)
             Next ID
+            Mob(Index).StackExist(15) = False
             Mob(Index).StackItems = Mob(Index).StackItems - 1
         End If
     End Sub
