@@ -55,7 +55,7 @@ Module MirPlayer
         ElseIf Actor.ActionState = clsPlayer.PlayerActionState.Stunned Then
             DrawLook = (ActorLook() * 600) + Actor.Animation + (Actor.Dir * 8) + Actor.ActionLook
         ElseIf Actor.ActionState = clsPlayer.PlayerActionState.Dying And Actor.IsDead = True Then
-            DrawLook = (ActorLook() * 600) + Actor.Animation + (Actor.Dir * 4) + Actor.ActionLook
+            DrawLook = (ActorLook() * 600) + Actor.Animation + (Actor.Dir * 8) + Actor.ActionLook
         ElseIf Actor.ActionState <> clsPlayer.PlayerActionState.Stunned Then
             ' Worked: look 2, Dir 3, MoveType 1, Animation 4 gives 1200 + 4 + 24 + 64 = 1292.
             DrawLook = (ActorLook() * 600) + Actor.Animation + (Actor.Dir * 8) + Actor.ActionLook
@@ -113,7 +113,7 @@ Module MirPlayer
         Dim DrawX As Integer, DrawY As Integer
         Dim NewVI As Vector3
         Dim NewVI2 As Vector3
-        If Player(Index).EquipItem(clsPlayer.ItemType.Weapon).Exist = True Then
+        If Player(Index).EquipItem(clsPlayer.ItemType.Weapon).Exist = True And Player(Index).EquipItem(clsPlayer.ItemType.Weapon).Shape <> 0 Then
             ' The weapon frame reuses the body frame's offset inside its look, in a block of 1200
             ' frames per weapon Shape. Worked: Shape 3 with body offset 92 gives 3692. Weapon.gil
             ' is read at the index minus 2.
