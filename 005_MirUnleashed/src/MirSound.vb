@@ -144,10 +144,13 @@ Module MirSound
                 If StackSoundExist(i) Then
                     ' Only one sound is opened per call. It is the lowest filled slot, so sounds
                     ' play in slot order, not in the order they were queued.
-                    OpenSound(StackSoundPath(i))
-                    StackSoundExist(i) = False
-                    Variables.SoundPlayTick = DateTime.Now.Ticks
-                    Variables.SoundPlayBusy = False
+                    Try
+                        OpenSound(StackSoundPath(i))
+                    Finally
+                        StackSoundExist(i) = False
+                        Variables.SoundPlayTick = DateTime.Now.Ticks
+                        Variables.SoundPlayBusy = False
+                    End Try
                     Return
 
                 End If
@@ -202,7 +205,9 @@ Module MirSound
                 ' アイテムエラーチェック
                 If SoundBuffer(I) Is Nothing Then
                     ' 新しいバッファを追加
-                    SoundBuffer(I) = New SecondaryBuffer(New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Wav\" & Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read), DS)
+                    Using WavStream As New System.IO.FileStream(My.Application.Info.DirectoryPath & "\Wav\" & Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+                        SoundBuffer(I) = New SecondaryBuffer(WavStream, DS)
+                    End Using
                     ' Default flags play the sound once. The buffer stays in its slot until the
                     ' pool is cleared.
                     SoundBuffer(I).Play(0, BufferPlayFlags.Default)
@@ -215,6 +220,7 @@ Module MirSound
 
                 ' Free 0-25
                 For ii = 0 To 25
+                    If SoundBuffer(ii) IsNot Nothing Then SoundBuffer(ii).Dispose()
                     SoundBuffer(ii) = Nothing
                 Next
 
@@ -226,6 +232,7 @@ Module MirSound
 
                 ' Free 25-50
                 For ii = 25 To 50
+                    If SoundBuffer(ii) IsNot Nothing Then SoundBuffer(ii).Dispose()
                     SoundBuffer(ii) = Nothing
                 Next
 
