@@ -240,9 +240,9 @@ Module MirText
                         ElseIf ChatColour(I) = 4 Then
                             TempText.Size8.D3DBold.DrawText(GameSprite, ChatText(I), GUI(3).X + 24, GUI(3).Y + 29 + ((I - StartW - (ChatPointer - ChatLines)) * 14) - 156 + 16 + 11, Color.FromArgb(255, 255, 0))
                         ElseIf ChatColour(I) = 1 Then
-                            TempText.Size8.D3DBold.DrawText(GameSprite, ChatText(I), GUI(3).X + 24, GUI(3).Y + 29 + ((I - StartW - (ChatPointer - ChatLines)) * 14) - -156 + 16 + 11, Color.FromArgb(255, 150, 150))
+                            TempText.Size8.D3DBold.DrawText(GameSprite, ChatText(I), GUI(3).X + 24, GUI(3).Y + 29 + ((I - StartW - (ChatPointer - ChatLines)) * 14) - 156 + 16 + 11, Color.FromArgb(255, 150, 150))
                         ElseIf ChatColour(I) = 2 Then
-                            TempText.Size8.D3DBold.DrawText(GameSprite, ChatText(I), GUI(3).X + 24, GUI(3).Y + 29 + ((I - StartW - (ChatPointer - ChatLines)) * 14) - -156 + 16 + 11, Color.FromArgb(100, 100, 255))
+                            TempText.Size8.D3DBold.DrawText(GameSprite, ChatText(I), GUI(3).X + 24, GUI(3).Y + 29 + ((I - StartW - (ChatPointer - ChatLines)) * 14) - 156 + 16 + 11, Color.FromArgb(100, 100, 255))
                         ElseIf ChatColour(I) = 5 Then
                             ' Colours 5 and 6 use the normal-weight font. Every other colour is
                             ' drawn bold.
@@ -316,7 +316,10 @@ Module MirText
                 ChatText(Y) = ChatText(Y + 1)
                 ChatColour(Y) = ChatColour(Y + 1)
                 ChatPlayerID(Y) = ChatPlayerID(Y + 1)
+                ChatOverHead(Y) = ChatOverHead(Y + 1)
+                ChatOverHeadTick(Y) = ChatOverHeadTick(Y + 1)
             Next Y
+            ChatOverHead(699) = False
             ChatExist(699) = True
             ChatText(699) = Text
             ChatColour(699) = Colour
@@ -414,6 +417,8 @@ Module MirText
                         Len1 = Microsoft.VisualBasic.Left$(Text, Length1)
                         Len2 = Text.Remove(0, Length1)
                         Text = Len1 & vbNewLine & Len2
+                    Else
+                        Len2 = ""
                     End If
                     Width = FindTextWidth(Text, TempText3.Size8.SystemNormal)
                     If Len2 = "" Then
@@ -657,7 +662,7 @@ Module MirText
         ElseIf Background = 3 Then
             DrawNoticeText()
         ElseIf Background = 1 Then
-            C = FindTextWidth(Config.ServerName, TempText.Size7.SystemBold)
+            C = FindTextWidth(Config.ServerName, TempText.Size8.SystemBold)
             TempText.Size8.D3DBold.DrawText(GameSprite, Config.ServerName, 406 - (C / 2), 6, Color.FromArgb(255, 255, 255))
 
             CharSelNew()
