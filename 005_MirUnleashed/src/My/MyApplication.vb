@@ -3,12 +3,14 @@ Namespace My
     Partial Friend Class MyApplication
 
         ''' <summary>
-        ''' Fires on any change, including when the network comes back. e.IsAvailable is not
-        ''' checked, so the warning shows either way.
+        ''' Fires on any change, including when the network comes back. e.IsNetworkAvailable is
+        ''' checked, so the warning shows only when the network is lost.
         ''' </summary>
         Private Sub MyApplication_NetworkAvailabilityChanged(ByVal sender As Object, ByVal e As Devices.NetworkAvailableEventArgs) Handles Me.NetworkAvailabilityChanged
-            MsgBox("Please check your internet connection.", MsgBoxStyle.Exclamation)
-            Global.MirUnleashed.Variables.Running = False
+            If Not e.IsNetworkAvailable Then
+                MsgBox("Please check your internet connection.", MsgBoxStyle.Exclamation)
+                Global.MirUnleashed.Variables.Running = False
+            End If
         End Sub
 
         Private Sub MyApplication_Shutdown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shutdown
