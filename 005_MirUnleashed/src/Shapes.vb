@@ -70,9 +70,9 @@ Module Shapes
                 Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 195, GUI(1).Y + 195 + 14, 1.0F, Color.FromArgb(100, 100, 100))
             End If
             If SelectBox = 6 Then
-                Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 222, GUI(1).Y + 223 + 14, 1.0F, Color.FromArgb(255, 255, 0))
+                Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 222, GUI(1).Y + 222 + 14, 1.0F, Color.FromArgb(255, 255, 0))
             Else
-                Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 222, GUI(1).Y + 223 + 14, 1.0F, Color.FromArgb(100, 100, 100))
+                Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 222, GUI(1).Y + 222 + 14, 1.0F, Color.FromArgb(100, 100, 100))
             End If
             If SelectBox = 7 Then
                 Engine.DrawBox(GUI(1).X + 124, GUI(1).X + 124 + 156, GUI(1).Y + 243, GUI(1).Y + 243 + 14, 1.0F, Color.FromArgb(255, 255, 0))
