@@ -689,6 +689,7 @@ Module modClient
                 Poison = bodyarray(pos)
                 AddPlayer(PlayerID, Name, NameColour, Character, X, Y, Dir, Light, Class1, Gender, _
                               EquipShape1, equipShape2, EquipShape3, EquipShape4, Reved, Skeleton, Death, Poison)
+                Player(PlayerGameIndex(PlayerID)).Hair = Hair
             Case 3
                 Dim bodyarray() As String
                 bodyarray = Split(body, "/")
