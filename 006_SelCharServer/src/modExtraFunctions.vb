@@ -5,6 +5,7 @@ Imports System.Text
 Module modExtraFunctions
 
     Private ASCIIString As String = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789"
+    Private Generator As New Random()
     Public LogStream As FileStream
     ''' <summary>
     ''' Set once at startup as day-month-year without zero padding.
@@ -41,9 +42,10 @@ Module modExtraFunctions
         Return False
     End Function
     Public Function Rand(ByVal min As Integer, ByVal max As Integer) As Integer
-        Dim Generator As New Random()
         ' max is exclusive.
-        Rand = Generator.Next(min, max)
+        SyncLock Generator
+            Rand = Generator.Next(min, max)
+        End SyncLock
     End Function
     Public Sub Log(ByVal Title As String, ByVal Message As String, Optional ByVal NewStart As Integer = 0)
         If Config.EnableLogging Then
