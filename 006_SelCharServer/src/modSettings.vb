@@ -73,7 +73,7 @@ Module modSettings
 EXIT_SUB:
             Reader.Close()
             ' Adds a trailing backslash, so "Logs" becomes "Logs\".
-            If LogDir.EndsWith("\") = False Then
+            If LogDir IsNot Nothing AndAlso LogDir.EndsWith("\") = False Then
                 LogDir &= "\"
             End If
         End Sub
