@@ -1154,7 +1154,7 @@ Module modMainServer
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
-        DR.Close()
+        If DR IsNot Nothing Then DR.Close()
         SqlAccCmd.Dispose()
         DR = Nothing
         SqlAccCmd = Nothing
