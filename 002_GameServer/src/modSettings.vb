@@ -97,7 +97,7 @@ Module modSettings
             Loop
 EXIT_SUB:
             Reader.Close()
-            If LogDir.EndsWith("\") = False Then
+            If LogDir IsNot Nothing AndAlso LogDir.EndsWith("\") = False Then
                 LogDir &= "\"
             End If
         End Sub
