@@ -124,6 +124,7 @@ Public Function Encode6BitBuf(ByVal Src As String, ByVal DestLen As Integer)
                     destChars += 1
                 Else
                 Dest &= Chr(d0 + 40)
+                Dest &= Chr(d1 + 40)
                 destChars += 1
             End If
                 bitPos = 0

@@ -138,14 +138,14 @@ Module EDCode
                 Result = Result + Chr(nCh + 40)
                 DestPos = DestPos + 1
             Else
-                ' Once DestPos reaches DestLen - 1, the carried bits are dropped. DestPos rises by
-                ' one in either branch.
+                ' DestPos rises by one in either branch.
                 If DestPos < (DestLen - 1) Then
                     Result = Result + Chr(nCh + 40)
                     Result = Result + Chr(nBuf + 40)
                     DestPos = DestPos + 1
                 Else
                     Result = Result + Chr(nCh + 40)
+                    Result = Result + Chr(nBuf + 40)
                     DestPos = DestPos + 1
                 End If
 

@@ -90,4 +90,11 @@ Public Class JourneyTests
         WaitFor(Function() Actor.Level = 1)
         Assert.Equal(1, CInt(Actor.Level))
     End Sub
+
+    <Fact>
+    Public Sub TextOfMoreThan511CharactersCrossesTheWireWhole()
+        Dim Text As String = String.Join(" ", Enumerable.Repeat("hello there", 60))
+        Assert.Equal(Text, Game_Server.EDCode.DecodeString(EDCode.EncodeString(Text)))
+        Assert.Equal(Text, EDCode.DecodeString(Game_Server.EDCode.EncodeString(Text)))
+    End Sub
 End Class
