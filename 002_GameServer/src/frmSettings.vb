@@ -23,17 +23,28 @@ Public Class frmSettings
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        ' CInt and CLng throw on empty or non-numeric text, so the numbers are read before Config
+        ' is changed.
+        Dim nLoginPort, nSelChrPort, nGamePort As Integer
+        Dim nClientVersion As Long
+        Try
+            nLoginPort = CInt(txtLoginPort.Text)
+            nClientVersion = CLng(txtClientVersion.Text)
+            nSelChrPort = CInt(txtSelCharPort.Text)
+            nGamePort = CInt(txtGameServerPort.Text)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            MsgBox("Ports and the client version must be whole numbers.")
+            Exit Sub
+        End Try
         Config.ServerName = txtServerName.Text
         Config.LoginIP = txtLoginIP.Text
-        ' CInt throws on empty or non-numeric text, so fields assigned above stay changed in
-        ' Config while nothing is saved.
-        Config.LoginPort = CInt(txtLoginPort.Text)
+        Config.LoginPort = nLoginPort
         Config.LogDir = txtLogDir.Text
-        Config.ClientVersion = CLng(txtClientVersion.Text)
+        Config.ClientVersion = nClientVersion
         Config.SelChrIP = txtSelCharIP.Text
-        Config.SelChrPort = CInt(txtSelCharPort.Text)
+        Config.SelChrPort = nSelChrPort
         Config.GameIP = txtGameServerIP.Text
-        Config.GamePort = CInt(txtGameServerPort.Text)
+        Config.GamePort = nGamePort
         Config.SQLIP = txtSQLIP.Text
         Config.SQLLogin = txtSQLLogin.Text
         Config.SQLPass = txtSQLPassword.Text
