@@ -26,14 +26,24 @@ Public Class frmSettings
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        ' CInt throws on empty or non-numeric text, so the ports are read before Config is changed.
+        Dim nLoginPort, nSelChrPort, nGamePort As Integer
+        Try
+            nLoginPort = CInt(txtLoginPort.Text)
+            nSelChrPort = CInt(txtSelCharPort.Text)
+            nGamePort = CInt(txtGameServerPort.Text)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            MsgBox("Ports must be whole numbers.")
+            Exit Sub
+        End Try
         Config.ServerName = txtServerName.Text
         Config.LoginIP = txtLoginIP.Text
-        Config.LoginPort = CInt(txtLoginPort.Text)
+        Config.LoginPort = nLoginPort
         Config.LogDir = txtLogDir.Text
         Config.SelChrIP = txtSelCharIP.Text
-        Config.SelChrPort = CInt(txtSelCharPort.Text)
+        Config.SelChrPort = nSelChrPort
         Config.GameIP = txtGameServerIP.Text
-        Config.GamePort = CInt(txtGameServerPort.Text)
+        Config.GamePort = nGamePort
         Config.SQLIP = txtSQLIP.Text
         Config.SQLLogin = txtSQLLogin.Text
         Config.SQLPass = txtSQLPassword.Text
