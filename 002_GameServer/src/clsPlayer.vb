@@ -255,6 +255,7 @@ Public Class clsPlayer
             Reader = Nothing
             Cmd = Nothing
         Catch ex As Exception
+            If Reader IsNot Nothing Then Reader.Close()
             ' Any failure shows a message box and keeps the items read before the error.
             Windows.Forms.MessageBox.Show("LoadBagItems: " & ex.Message)
         End Try
@@ -326,6 +327,7 @@ Public Class clsPlayer
             Reader = Nothing
             Cmd = Nothing
         Catch ex As Exception
+            If Reader IsNot Nothing Then Reader.Close()
             MessageBox.Show("LoadEquipmentItems: " & ex.Message)
         End Try
     End Sub
@@ -828,6 +830,7 @@ SkipItem:
             Reader = Nothing
             Cmd = Nothing
         Catch ex As Exception
+            If Reader IsNot Nothing Then Reader.Close()
         End Try
     End Sub
     Public Sub GetNameColour()
