@@ -723,8 +723,8 @@ Module modGame
                 End If
                 I += 1
             Loop While I < 50 And Found = False
-            ' If all 50 tries fail, the last rolled point is still returned, and it may be off the
-            ' map or on a blocked tile.
+            ' If all 50 tries fail, the point itself is returned.
+            If Not Found Then Return New Point(tX, tY)
             Dim P As Point
             P.X = RX
             P.Y = RY
