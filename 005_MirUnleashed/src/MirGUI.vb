@@ -79,6 +79,7 @@ NextIndex:
                 'Blue Bar
                 PosX = ((Variables.Actor.MainLeft - Variables.Actor.MainPlaceX) + (Variables.Actor.MainWidth / 6))
                 PosY = (Variables.Actor.MainTop - Variables.Actor.MainPlaceY) - 56 - 2
+                rec.Width = 0
                 If Variables.Actor.MaxMP <> 0 Then rec.Width = 28 * (Variables.Actor.MP / Variables.Actor.MaxMP)
                 rec.Height = 4
             ElseIf loopC = 12 Then
@@ -130,6 +131,7 @@ NextIndex:
                 'Blue Bar
                 PosX = ((Variables.Player(Index).MainLeft - Variables.Player(Index).MainPlaceX) + (Variables.Player(Index).MainWidth / 6))
                 PosY = (Variables.Player(Index).MainTop - Variables.Player(Index).MainPlaceY) - 56 - 2
+                rec.Width = 0
                 If Variables.Player(Index).MaxMP <> 0 Then rec.Width = 28 * (Variables.Player(Index).MP / Variables.Player(Index).MaxMP)
                 rec.Height = 4
             ElseIf loopC = 12 Then
