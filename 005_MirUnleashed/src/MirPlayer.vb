@@ -199,7 +199,7 @@ Module MirPlayer
         ElseIf Player(Index).ActionState = clsPlayer.PlayerActionState.Stunned Then
             DrawLook = (PlayerLook(Index) * 600) + Player(Index).Animation + (Player(Index).Dir * 8) + Player(Index).ActionLook
         ElseIf Player(Index).ActionState = clsPlayer.PlayerActionState.Dying And Player(Index).IsDead = True Then
-            DrawLook = (PlayerLook(Index) * 600) + Player(Index).Animation + (Player(Index).Dir * 4) + Player(Index).ActionLook
+            DrawLook = (PlayerLook(Index) * 600) + Player(Index).Animation + (Player(Index).Dir * 8) + Player(Index).ActionLook
         End If
 
         If HumTextureLoaded(DrawLook) = False Then
@@ -333,9 +333,9 @@ Module MirPlayer
             If Actor.StackActionType(0) = clsPlayer.PlayerActionType.Move Then
                 AddTilePlayerCollsion(Actor.X, Actor.Y)
             End If
-            ' Shift slots 1 to 15 down by one so the next action sits in slot 0. This must run
-            ' after the state switch above, which still reads slot 0. StackItems is then lowered
-            ' so it keeps pointing at the first free slot.
+            ' Shift slots 1 to 15 down by one and free slot 15, so the next action sits in slot 0.
+            ' This must run after the state switch above, which still reads slot 0. StackItems is
+            ' then lowered so it keeps pointing at the first free slot.
             For i As Short = 0 To 14
                 Actor.StackCordX(i) = Actor.StackCordX(i + 1)
                 Actor.StackCordY(i) = Actor.StackCordY(i + 1)
@@ -345,6 +345,7 @@ Module MirPlayer
                 Actor.StackActionType(i) = Actor.StackActionType(i + 1)
                 Actor.StackUseSound(i) = Actor.StackUseSound(i + 1)
             Next i
+            Actor.StackExist(15) = False
             Actor.StackItems = Actor.StackItems - 1
         End If
     End Sub
@@ -398,6 +399,7 @@ Module MirPlayer
                 Player(Index).StackActionType(i) = Player(Index).StackActionType(i + 1)
                 Player(Index).StackUseSound(i) = Player(Index).StackUseSound(i + 1)
             Next i
+            Player(Index).StackExist(15) = False
             Player(Index).StackItems = Player(Index).StackItems - 1
         End If
     End Sub
