@@ -492,9 +492,9 @@ Module MirInput
                     ' The selection flag covers the whole line, so copy and cut take all of
                     ' InputChat.
                     InputChatSelected = True
-                ElseIf CtrlDown = True And E.KeyCode = Keys.C And InputChatSelected = True Then
+                ElseIf CtrlDown = True And E.KeyCode = Keys.C And InputChatSelected = True And Not Len(InputChat) = 0 Then
                     Clipboard.SetText(InputChat)
-                ElseIf CtrlDown = True And E.KeyCode = Keys.X And InputChatSelected = True Then
+                ElseIf CtrlDown = True And E.KeyCode = Keys.X And InputChatSelected = True And Not Len(InputChat) = 0 Then
                     Clipboard.SetText(InputChat)
                     InputChat = ""
                 End If
