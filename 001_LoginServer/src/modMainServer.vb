@@ -50,15 +50,15 @@ Module modMainServer
         Dim wIdent As Short = EDCode.DecodePacketHeader(Packet).wIdent
 
         Select Case wIdent
-            Case 105
+            Case LoginMsg.CM_NEWACCOUNT_ADD
                 CreateAccount(Packet, State)
-            Case 110
+            Case LoginMsg.CM_CLIENT_VERSION
                 CheckClientVersion(Packet, State)
-            Case 108
+            Case LoginMsg.CM_CHANGEPASSWORD
                 ChangePassword(Packet, State)
-            Case 102
+            Case LoginMsg.CM_LOGIN_TRY
                 CheckLogin(Packet, State)
-            Case 112
+            Case LoginMsg.CM_SEL_SERVER
                 SelectServer(Packet, State)
         End Select
     End Sub
