@@ -123,33 +123,33 @@ Module modMainServer
             NewConnection(Body, State)
         Else
             Select Case Header.wIdent
-                Case 130 'GM_GOGAME
+                Case GameMsg.CM_GOGAME
                     ProcessGoGame(State)
-                Case 135 'GM_MOVE
+                Case GameMsg.CM_MOVE
                     ProcessMove(Header, State)
-                Case 143
+                Case GameMsg.CM_TURN
                     ProcessTurn(Header, State)
-                Case 144
+                Case GameMsg.CM_CHAT
                     ProcessChat(Body, State)
-                Case 154
+                Case GameMsg.CM_CLICKNPC
                     ProcessClickNpc(Header, State)
-                Case 155
+                Case GameMsg.CM_CLICKNPC_MENU
                     ProcessClickNpcMenu(Header, Body, State)
-                Case 156
+                Case GameMsg.CM_NORMAL_HIT
                     ProcessHit(Header, State)
-                Case 157
-                Case 158
-                Case 166
+                Case GameMsg.CM_TWOHANDED_HIT
+                Case GameMsg.CM_PICKAXE_HIT
+                Case GameMsg.CM_USEMAGIC
                     ProcessMagicAttack(Header, State)
-                Case 174
+                Case GameMsg.CM_WEAR_ITEM
                     ProcessWearItem(Header, State)
-                Case 175
+                Case GameMsg.CM_TAKEOFF_ITEM
                     ProcessTakeOffItem(Header, State)
-                Case 182
+                Case GameMsg.CM_DROP_ITEM
                     ProcessDropItem(Header, State)
-                Case 184
+                Case GameMsg.CM_PICKUP_ITEM
                     ProcessPickupItem(Header, State)
-                Case 186
+                Case GameMsg.CM_USE_ITEM
                     ProcessUseItem(Header, State)
 
 
