@@ -329,7 +329,7 @@ SkipLoop5:
         Public NpcCode As New clsNpcCode
 
         Public Sub ProccessNpcMain(ByVal Index As Integer)
-            Dim componentsMt2Main As String = "[@main]"
+            Dim MainSubTitle As String = "[@main]"
             Dim tmpNpccode As String
             Dim tmpNpcMainCode As String
             Dim i As Integer
@@ -341,7 +341,7 @@ SkipLoop5:
                 ' SubTitle keeps its brackets, so it is compared against "[@main]". If a
                 ' script has more than one [@main], the last one wins. If it has none,
                 ' subindex stays 0 and NpcSub(0) is read.
-                If NpcCode.NpcSub(i).SubTitle.ToLower = componentsMt2Main Then
+                If NpcCode.NpcSub(i).SubTitle.ToLower = MainSubTitle Then
                     subindex = i
                 End If
 
