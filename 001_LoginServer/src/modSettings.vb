@@ -41,43 +41,43 @@ Module modSettings
             Do Until s = "sajfahfoaso"
 
                 If s.IndexOf("=") <> -1 Then
-                    Dim Asd() As String
+                    Dim KeyAndValue() As String
                     ' Only the text between the first and second "=" is kept as the value. Keys
                     ' are matched case-sensitively, so "SelcharIp" must be spelt exactly so in the
                     ' file.
-                    Asd = s.Split("="c)
-                    Select Case Asd.GetValue(0)
+                    KeyAndValue = s.Split("="c)
+                    Select Case KeyAndValue.GetValue(0)
                         Case "ServerName"
-                            ServerName = Asd.GetValue(1)
+                            ServerName = KeyAndValue.GetValue(1)
                         Case "LoginIP"
-                            LoginIP = Asd.GetValue(1)
+                            LoginIP = KeyAndValue.GetValue(1)
                         Case "LoginPort"
                             ' Port and flag values are converted implicitly from text; a value
                             ' that fails conversion jumps to ende and the remaining lines are not
                             ' read.
-                            LoginPort = Asd.GetValue(1)
+                            LoginPort = KeyAndValue.GetValue(1)
                         Case "EnableMakingID"
-                            EnableMakingID = Asd.GetValue(1)
+                            EnableMakingID = KeyAndValue.GetValue(1)
                         Case "EnableLogging"
-                            EnableLogging = Asd.GetValue(1)
+                            EnableLogging = KeyAndValue.GetValue(1)
                         Case "ForceUpdateAccount"
-                            ForceUpdateAccount = Asd.GetValue(1)
+                            ForceUpdateAccount = KeyAndValue.GetValue(1)
                         Case "LogDir"
-                            LogDir = asd.GetValue(1)
+                            LogDir = KeyAndValue.GetValue(1)
                         Case "SelcharIp"
-                            SelChrIP = Asd.GetValue(1)
+                            SelChrIP = KeyAndValue.GetValue(1)
                         Case "SelcharPort"
-                            SelChrPort = Asd.GetValue(1)
+                            SelChrPort = KeyAndValue.GetValue(1)
                         Case "GameServerIP"
-                            GameIP = Asd.GetValue(1)
+                            GameIP = KeyAndValue.GetValue(1)
                         Case "GameServerPort"
-                            GamePort = Asd.GetValue(1)
+                            GamePort = KeyAndValue.GetValue(1)
                         Case "SqlLogin"
-                            SQLLogin = Asd.GetValue(1)
+                            SQLLogin = KeyAndValue.GetValue(1)
                         Case "SqlPass"
-                            SQLPass = Asd.GetValue(1)
+                            SQLPass = KeyAndValue.GetValue(1)
                         Case "SqlIp"
-                            SQLIP = Asd.GetValue(1)
+                            SQLIP = KeyAndValue.GetValue(1)
                     End Select
 				End If
 
