@@ -204,13 +204,13 @@ Module LoadTextures
                     ' The index lives in the Data folder under the library's base name with a .gix
                     ' extension, and any folder in Filename is dropped. A missing index file
                     ' throws from FileMode.Open.
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
                     ' The buffer holds Length + 1 bytes, so the decoded text ends in one Chr(0). A
                     ' 10-byte index gives 11 characters, and the last line of Details carries that
                     ' trailing null.
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     ' ASCII decoding turns any byte above 127 into "?", so the index is read as
                     ' plain ASCII text.
                     Library.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
@@ -221,20 +221,20 @@ Module LoadTextures
                 ' reloaded, so a later call of the same type with another file name still gets the
                 ' first file's index.
                 If libTiles.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libTiles.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libTiles.LibraryDetails
                 Else : Library.LibraryDetails = libTiles.LibraryDetails
                 End If
             Case 2
                 If libSmTiles.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libSmTiles.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libSmTiles.LibraryDetails
                 Else : Library.LibraryDetails = libSmTiles.LibraryDetails
@@ -246,40 +246,40 @@ Module LoadTextures
                     Case 0
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         End If
                     Case 1
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         End If
                     Case 2
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         End If
                     Case 3
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -287,10 +287,10 @@ Module LoadTextures
                     Case 4
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -298,10 +298,10 @@ Module LoadTextures
                     Case 5
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -309,10 +309,10 @@ Module LoadTextures
                     Case 6
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -320,10 +320,10 @@ Module LoadTextures
                     Case 7
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -331,10 +331,10 @@ Module LoadTextures
                     Case 8
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -342,10 +342,10 @@ Module LoadTextures
                     Case 9
 
                         If libObjects(ObjectsExtra).LibraryDetails = "" Then
-                            Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                            Dim buffer(CInt(ipffle.Length)) As Byte
-                            ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                            ipffle.Close()
+                            Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                            Dim buffer(CInt(IndexFile.Length)) As Byte
+                            IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                            IndexFile.Close()
                             libObjects(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                             Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
                         Else : Library.LibraryDetails = libObjects(ObjectsExtra).LibraryDetails
@@ -353,10 +353,10 @@ Module LoadTextures
                 End Select
             Case 4
                 If libBackground.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libBackground.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libBackground.LibraryDetails
                 Else : Library.LibraryDetails = libBackground.LibraryDetails
@@ -364,20 +364,20 @@ Module LoadTextures
             Case 5
                 ' ObjectsExtra must be 0 to 5 here, the bounds of libCharSel.
                 If libCharSel(ObjectsExtra).LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libCharSel(ObjectsExtra).LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libCharSel(ObjectsExtra).LibraryDetails
                 Else : Library.LibraryDetails = libCharSel(ObjectsExtra).LibraryDetails
                 End If
             Case 6
                 If libButtons0.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libButtons0.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libButtons0.LibraryDetails
                 Else : Library.LibraryDetails = libButtons0.LibraryDetails
@@ -385,40 +385,40 @@ Module LoadTextures
 
             Case 7
                 If libHum.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libHum.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libHum.LibraryDetails
                 Else : Library.LibraryDetails = libHum.LibraryDetails
                 End If
             Case 8
                 If libGUI.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libGUI.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libGUI.LibraryDetails
                 Else : Library.LibraryDetails = libGUI.LibraryDetails
                 End If
             Case 9
                 If libButtons1.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libButtons1.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libButtons1.LibraryDetails
                 Else : Library.LibraryDetails = libButtons1.LibraryDetails
                 End If
             Case 10
                 If libHumEffect.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libHumEffect.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libHumEffect.LibraryDetails
                 Else
@@ -426,10 +426,10 @@ Module LoadTextures
                 End If
             Case 11
                 If libNPC.LibraryDetails = "" Then
-                    Dim ipffle As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
-                    Dim buffer(CInt(ipffle.Length)) As Byte
-                    ipffle.Read(buffer, 0, CInt(ipffle.Length))
-                    ipffle.Close()
+                    Dim IndexFile As New FileStream(My.Application.Info.DirectoryPath + "\Data\" + Path.GetFileNameWithoutExtension(Filename) + ".gix", FileMode.Open)
+                    Dim buffer(CInt(IndexFile.Length)) As Byte
+                    IndexFile.Read(buffer, 0, CInt(IndexFile.Length))
+                    IndexFile.Close()
                     libNPC.LibraryDetails = System.Text.Encoding.ASCII.GetString(buffer)
                     Library.LibraryDetails = libNPC.LibraryDetails
                 Else
