@@ -127,15 +127,9 @@ Module EDCode
                 Result = Result & Chr(cBits + 40)
                 nDestPos = nDestPos + 1
             Else
-                If nDestPos < (DestLen - 1) Then
-                    Result = Result & Chr(cBits + 40)
-                    Result = Result & Chr(cRest + 40)
-                    nDestPos = nDestPos + 1
-                Else
-                    Result = Result & Chr(cBits + 40)
-                    Result = Result & Chr(cRest + 40)
-                    nDestPos = nDestPos + 1
-                End If
+                Result = Result & Chr(cBits + 40)
+                Result = Result & Chr(cRest + 40)
+                nDestPos = nDestPos + 1
                 nLeft = 0
                 cRest = 0
             End If

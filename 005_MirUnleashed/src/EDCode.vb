@@ -118,15 +118,9 @@ Public Function Encode6BitBuf(ByVal Src As String, ByVal DestLen As Integer)
                 Dest &= Chr(d0 + 40)
                 destChars += 1
             Else
-                If (destChars < (DestLen - 1)) Then
-                Dest &= Chr(d0 + 40)
-                Dest &= Chr(d1 + 40)
-                    destChars += 1
-                Else
                 Dest &= Chr(d0 + 40)
                 Dest &= Chr(d1 + 40)
                 destChars += 1
-            End If
                 bitPos = 0
                 d1 = 0
             End If

@@ -138,16 +138,9 @@ Module EDCode
                 Result = Result + Chr(nCh + 40)
                 DestPos = DestPos + 1
             Else
-                ' DestPos rises by one in either branch.
-                If DestPos < (DestLen - 1) Then
-                    Result = Result + Chr(nCh + 40)
-                    Result = Result + Chr(nBuf + 40)
-                    DestPos = DestPos + 1
-                Else
-                    Result = Result + Chr(nCh + 40)
-                    Result = Result + Chr(nBuf + 40)
-                    DestPos = DestPos + 1
-                End If
+                Result = Result + Chr(nCh + 40)
+                Result = Result + Chr(nBuf + 40)
+                DestPos = DestPos + 1
 
                 nBitPos = 0
                 nBuf = 0
