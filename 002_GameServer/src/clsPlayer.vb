@@ -334,10 +334,11 @@ Public Class clsPlayer
 
     Private Sub FirstLogin()
         Dim SelectedCoords As Point
-        ' player is a newbie 
+        ' player is a newbie: starts with the full HP and MP of Level 1
+        Level = 1
+        CalcBasicStats()
         HP = MaxHP
         MP = MaxMP
-        Level = 1
         HomeMap = Config.StartMap
         HomeX = Config.StartX
         HomeY = Config.StartY
@@ -434,6 +435,7 @@ SkipItem:
     Public Function PickupItem(ByVal ItemID As Long) As Integer
         Dim tMap As Map = Maps(Map)
         Dim PlayerItem As clsPlayerItem
+        If GetEmptyBagSlot() = -1 Then Return 2 'No room in the bag
         ' Drops maps a key to an ItemID, so the key is found by value before removal.
         If tMap.Drops.ContainsValue(ItemID) Then 'Make sure Item is on the Map
             PlayerItem = CType(PlayerItemList(ItemID), clsPlayerItem)
@@ -447,8 +449,8 @@ SkipItem:
                     Dim ID As Object = GetKeyFromValue(LocalDropItems, ItemID)
                     If ID IsNot Nothing Then LocalDropItems.Remove(ID)
                     AddItemToBag(PlayerItem)
-                    ' Returns 0 on pickup and 2 for any failure: not on this map, not in
-                    ' PlayerItemList, or not on the player's cell.
+                    ' Returns 0 on pickup and 2 for any failure: a full bag, not on this map,
+                    ' not in PlayerItemList, or not on the player's cell.
                     Return 0 'We got the item
                 End If
             End If
@@ -536,6 +538,7 @@ SkipItem:
         If Slot = EquipType.Floor Then
             Return 1 'Could not find the Item
         End If
+        If GetEmptyBagSlot() = -1 Then Return TakeOffError.ErrorAssigning 'No room in the bag
         RemoveItemStats(Item)
 
         'Clear the Equipment slot
@@ -708,8 +711,8 @@ SkipItem:
 
 
         ' The threshold for the current level is MaxExpList(Level - 1), so a Level 1 character
-        ' uses index 0.
-        If Exp + Amount >= MaxExpList(Level - 1) Then
+        ' uses index 0; index 50 serves every level above 50, as in LevelUp.
+        If Exp + Amount >= MaxExpList(Math.Min(Level - 1, 50)) Then
             Level += 1
             If TargetId IsNot Nothing Then
                 modOutgoing.Packets.SendExpAdd(StateId, Exp, Amount)
@@ -723,7 +726,7 @@ SkipItem:
             ' Level was already raised, so Level - 2 is the threshold just passed. Example:
             ' threshold 100, Exp 80, Amount 50 gives Exp 130, a carry of 30, and then Exp 30 at
             ' the new level. The carry is held in an Integer, so it must fit the Int32 range.
-            Dim NewExpAdd As Integer = Exp - MaxExpList(Level - 2)
+            Dim NewExpAdd As Integer = Exp - MaxExpList(Math.Min(Level - 2, 50))
             Exp = 0
             ' The recursive call passes no target, which skips monster scaling and sends -1 as the
             ' amount. A carry that reaches the next threshold too raises another level in the same
@@ -920,12 +923,13 @@ SkipItem:
         HPRecov = 0 : MPRecov = 0 : HPLeech = 0 : MPLeech = 0
         PoisonEvasion = 0 : PoisonRecov = 0 : MagicEvasion = 0
 
-        ' After both pairs run, HP and MP always equal MaxHP and MaxMP, whatever they held before.
+        ' HP and MP are kept between 0 and MaxHP and MaxMP, so a saved HP of 0 still marks a dead
+        ' character for LoadPlayer.
         If HP > MaxHP Then HP = MaxHP
         If MP > MaxMP Then MP = MaxMP
 
-        If HP < MaxHP Then HP = MaxHP
-        If MP < MaxMP Then MP = MaxMP
+        If HP < 0 Then HP = 0
+        If MP < 0 Then MP = 0
     End Sub
     Private Sub CalcItemStats()
         For Slot As Integer = 0 To 13
@@ -964,9 +968,10 @@ SkipItem:
     End Sub
 
     ''' <summary>
-    ''' A slot counts as free when it is empty or holds an item with ItemIndex 0.
+    ''' A slot counts as free when it is empty or holds an item with ItemIndex 0. A full bag
+    ''' returns -1.
     ''' </summary>
-    Private Function GetEmptyBagSlot() As Integer
+    Public Function GetEmptyBagSlot() As Integer
         For Slot As Integer = 0 To 55
             If BagItems(Slot) Is Nothing Then
                 Return Slot
@@ -974,6 +979,7 @@ SkipItem:
                 Return Slot
             End If
         Next
+        Return -1
     End Function
     Private Function FindItemInBag(ByVal ItemID As Long) As Integer
         Dim Counter As Integer

@@ -76,6 +76,7 @@ Module modGameMaster
             ' An amount of zero creates nothing.
             If Not tItem Is Nothing And Not Amount = 0 Then
                 For i = 0 To Amount - 1
+                    If Player.GetEmptyBagSlot() = -1 Then Exit Sub 'No room in the bag
                     Dim TempItem As New clsPlayerItem
                     ' Each copy gets its own ID and full durability, and one pickup packet is sent
                     ' per copy.

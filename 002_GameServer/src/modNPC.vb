@@ -340,12 +340,13 @@ SkipLoop5:
 
                 ' SubTitle keeps its brackets, so it is compared against "[@main]". If a
                 ' script has more than one [@main], the last one wins. If it has none,
-                ' subindex stays 0 and NpcSub(0) is read.
+                ' subindex stays 0 and nothing is sent.
                 If NpcCode.NpcSub(i).SubTitle.ToLower = MainSubTitle Then
                     subindex = i
                 End If
 
             Next
+            If subindex = 0 Then Exit Sub
 
             tmpNpcMainCode = NpcCode.NpcSub(subindex).NpcSay
 

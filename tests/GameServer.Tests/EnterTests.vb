@@ -17,6 +17,12 @@ Public Class EnterTests
             Dim Count As Integer = Status.GetStream().Read(Buffer, 0, 16)
             Assert.Equal("0", Text.Encoding.ASCII.GetString(Buffer, 0, Count))
         End Using
+        ' A port another program holds cannot be listened on.
+        Assert.Contains("[Socket] Listening on Port: 17200", LogLines(Window.lstLog))
+        Dim Taken As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Taken.Start()
+        Assert.False(New WinsockServer().Listen(CType(Taken.LocalEndpoint, Net.IPEndPoint).Port))
+        Taken.Stop()
     End Sub
 End Class
 
@@ -34,9 +40,11 @@ Public Class EnterGameTests
             User.Send(130)
             Dim NewMap As Reply = User.Expect(131)
             Assert.Equal("0/Village", NewMap.Body)
-            ' A random free cell within 6 of StartX, StartY.
+            ' A random free cell within 6 of StartX, StartY, with full HP.
             Assert.InRange(NewMap.Param, 4, 16)
             Assert.InRange(NewMap.Tag, 4, 16)
+            Dim Player As clsPlayer = ObjectList(CInt(NewMap.Recog))
+            Assert.Equal(Player.MaxHP, Player.HP)
             Assert.StartsWith("Walker1/", User.Expect(132).Body)
             Dim Items As New List(Of String)
             Dim Got As Reply = User.Receive()
@@ -102,6 +110,16 @@ Public Class EnterGameTests
                 Got = User.Receive()
             Loop
             Assert.Equal({"WoodenSword", "BaseDress(F)", "Candle"}, Items)
+        End Using
+
+        ' One who left dead comes back near home with a fifth of the HP.
+        Place("Fallen", 30, 30)
+        Execute("UPDATE TBL_Chars SET HP = 0 WHERE Character = @Value", "Fallen")
+        Dim Id As Integer
+        Using User As Client = Enter("Fallen", Id)
+            Dim Player As clsPlayer = ObjectList(Id)
+            Assert.Equal(Player.MaxHP \ 5, Player.HP)
+            Assert.InRange(Player.X, 4, 16)
         End Using
     End Sub
 End Class

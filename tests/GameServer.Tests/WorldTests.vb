@@ -328,6 +328,15 @@ Public Class ItemTests
             Assert.Equal(3L, Dresser.Expect(176).Recog)
             Dresser.Send(174, "", Dress, EquipType.FemaleArmour)
             Assert.Equal(Dress, Dresser.Expect(169).Recog)
+            ' A full bag keeps the dress on and loses nothing.
+            Dim Kept As clsPlayerItem = Player.BagItems(0)
+            For Slot As Integer = 1 To 55
+                Player.BagItems(Slot) = Kept
+            Next
+            Dresser.Send(175, "", Dress)
+            Assert.Equal(177, Dresser.Expect(177).Ident)
+            Assert.Same(PlayerItemList(Dress), Player.Equipment(EquipType.FemaleArmour))
+            Assert.Same(Kept, Player.BagItems(0))
         End Using
     End Sub
 
@@ -341,9 +350,24 @@ Public Class ItemTests
             Dropper.Send(182, "", Potion)
             Dim Dropped As Reply = Picker.Expect(180)
             Assert.Equal(Potion, Dropped.Recog)
-            Dim Item As clsPlayerItem = PlayerItemList(Potion)
-            ' The picker steps onto the item's cell and picks it up.
-            CType(ObjectList(PickerId), clsPlayer).PositionMove(Item.X, Item.Y)
+            Dim Item As clsPlayerItem
+            ' The drop is told before the server has finished it.
+            SyncLock ObjectList
+                Item = PlayerItemList(Potion)
+            End SyncLock
+            ' The picker steps onto the item's cell; a full bag leaves the item there.
+            Dim Player As clsPlayer = ObjectList(PickerId)
+            Player.PositionMove(Item.X, Item.Y)
+            Dim Kept As New clsPlayerItem With {.ItemIndex = Item.ItemIndex}
+            For Slot As Integer = 0 To 55
+                Player.BagItems(Slot) = Kept
+            Next
+            Picker.Send(184, "", Potion)
+            Picker.Send(175, "", Potion)
+            Picker.Expect(177)
+            Assert.Same(Kept, Player.BagItems(0))
+            Assert.Same(Item, PlayerItemList(Potion))
+            Player.BagItems(0) = Nothing
             Picker.Send(184, "", Potion)
             Assert.Equal("HPotion", Picker.Expect(167).Body.Split("/"c)(0))
             Assert.Equal(Potion, Dropper.Expect(183).Recog)
@@ -365,6 +389,10 @@ Public Class ItemTests
             Player.Level = 2
             Player.LevelUp()
             Assert.Equal(2, CInt(Player.Luck))
+            ' Past level 51 the last threshold still holds.
+            Player.Level = 52
+            Player.AddExp(10, Nothing)
+            Assert.Equal(10L, Player.Exp)
         End Using
     End Sub
 
