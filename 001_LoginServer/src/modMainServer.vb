@@ -24,8 +24,7 @@ Module modMainServer
     End Structure
 
     Public Sub StartServer()
-        Socket.Listen(Config.LoginPort)
-        AddLog("Socket", "Listening on Port: " & Config.LoginPort)
+        If Socket.Listen(Config.LoginPort) Then AddLog("Socket", "Listening on Port: " & Config.LoginPort) Else AddLog("Socket", "Unable to listen on Port: " & Config.LoginPort)
 
         If Config.EnableLogging Then LogStream = New IO.FileStream(Config.LogDir & LogFile & ".txt", IO.FileMode.Append)
         Log(":Login Server started", , LogType.Normal)

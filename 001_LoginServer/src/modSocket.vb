@@ -101,8 +101,11 @@ Module modSocket
             Dim LIP As String
             LIP = GetTok(client.RemoteEndPoint.ToString, 0, ":")
             ' Add assigns tState.Index, the key every later lookup uses, and stores the address
-            ' text used by the ban check and the disconnect event.
-            tState = SocketList.Add(tState, LIP)
+            ' text used by the ban check and the disconnect event. The table is changed by one
+            ' thread at a time, as in Disconnect.
+            SyncLock SocketList
+                tState = SocketList.Add(tState, LIP)
+            End SyncLock
             ReDim tState.Buffer(tState.BufferSize)
 
             'continue to listen:
@@ -308,22 +311,26 @@ Module modSocket
         End Function
 
         Public Sub SetLogin(ByVal Ind As Integer, ByVal Login As String)
-            If Not Lst.Item(Ind) Is Nothing Then
-                ' TempLst is a copy; writing it back on the next lines is what makes the change
-                ' stick.
-                Dim TempLst As ListType = Lst.Item(Ind)
-                TempLst.Login = Login
-                Lst.Item(Ind) = TempLst
-            End If
+            SyncLock Me
+                If Not Lst.Item(Ind) Is Nothing Then
+                    ' TempLst is a copy; writing it back on the next lines is what makes the change
+                    ' stick.
+                    Dim TempLst As ListType = Lst.Item(Ind)
+                    TempLst.Login = Login
+                    Lst.Item(Ind) = TempLst
+                End If
+            End SyncLock
 
         End Sub
 
         Public Sub SetCharacter(ByVal Ind As Integer, ByVal Character As String)
-            If Not Lst.Item(Ind) Is Nothing Then
-                Dim TempLst As ListType = Lst.Item(Ind)
-                TempLst.Character = Character
-                Lst.Item(Ind) = TempLst
-            End If
+            SyncLock Me
+                If Not Lst.Item(Ind) Is Nothing Then
+                    Dim TempLst As ListType = Lst.Item(Ind)
+                    TempLst.Character = Character
+                    Lst.Item(Ind) = TempLst
+                End If
+            End SyncLock
         End Sub
     End Class
 

@@ -68,9 +68,9 @@ Module modMainServer
         MonsterThread.Start()
         AddLog("Server", "Monster AI Started.")
 
-        Socket.Listen(Config.GamePort)
+        Dim Listening As Boolean = Socket.Listen(Config.GamePort)
         StatusSocket.Listen(25000)
-        AddLog("Socket", "Listening on Port: " & Config.GamePort)
+        If Listening Then AddLog("Socket", "Listening on Port: " & Config.GamePort) Else AddLog("Socket", "Unable to listen on Port: " & Config.GamePort)
 
         AddLog("::::Game Server started::::", "")
     End Sub

@@ -32,7 +32,10 @@ Module modSocket
 
         Public Lst As New List 'Makes the list object
 
-        Sub Listen(ByVal Port As Integer)
+        ''' <summary>
+        ''' Returns False when the game-server address cannot be bound or listened on.
+        ''' </summary>
+        Function Listen(ByVal Port As Integer) As Boolean
 
             'Set the game-server ip
             Dim GameServer As New System.Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
@@ -61,10 +64,11 @@ Module modSocket
                     .BeginAccept(AddressOf Accept, GameServer)
                 End With
             Catch ex As Exception
+                Return False
             End Try
 
             'Listen for fail-over's and accept connection
-            If Config.GameIP = "127.0.0.1" Then Exit Sub
+            If Config.GameIP = "127.0.0.1" Then Return True
             FIPa = System.Net.IPAddress.Parse("127.0.0.1")
             FIP = New System.Net.IPEndPoint(FIPa, Port)
             FailOver = New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
@@ -76,7 +80,8 @@ Module modSocket
                 End With
             Catch ex As Exception
             End Try
-        End Sub
+            Return True
+        End Function
 
         ''' <summary>
         ''' Starts an asynchronous send to slot Ind. Sending stays True until SendComplete, and
@@ -129,7 +134,7 @@ Module modSocket
 
         ''' <summary>
         ''' Completes one accept and stores the socket in the session table. The listener is
-        ''' re-armed right after the slot is taken, so a full table does not stop further accepts.
+        ''' re-armed first, so neither a failed accept nor a full table stops further accepts.
         ''' </summary>
         Private Sub Accept(ByVal ar As IAsyncResult)
 
@@ -138,14 +143,17 @@ Module modSocket
             Dim ReceiveSock As Net.Sockets.Socket
 
             Try
+                ListenSock.BeginAccept(AddressOf Accept, ListenSock)
+
                 Index += 1
                 ReceiveSock = ListenSock.EndAccept(ar)
                 State.WSocket = ReceiveSock
                 ' Lst.Add returns -1 when all 32768 slots are taken. Otherwise it returns the slot
-                ' number, which becomes the Ind used by SendData and EndConn.
-                State.Index = Lst.Add(State, GetTok(ReceiveSock.RemoteEndPoint.ToString, 0, ":"))
-
-                ListenSock.BeginAccept(AddressOf Accept, ListenSock)
+                ' number, which becomes the Ind used by SendData and EndConn. Both listeners'
+                ' accepts and the disconnects change the table, one at a time.
+                SyncLock Lst
+                    State.Index = Lst.Add(State, GetTok(ReceiveSock.RemoteEndPoint.ToString, 0, ":"))
+                End SyncLock
 
                 If State.Index = -1 Then
                     'No free slot in the session table
@@ -241,9 +249,9 @@ Module modSocket
                         If Not State Is Nothing Then
                             If State.QueueCount <> 0 Then
                                 If State.Sending = False Then
-                                    ' Sends QueueItem(QueueCount - 1), the most recently added
-                                    ' entry.
-                                    SendDataNow(State.QueueItem(State.QueueCount - 1), State.Index)
+                                    ' Sends QueueItem(0), the oldest entry, which UpdateQueue
+                                    ' then removes.
+                                    SendDataNow(State.QueueItem(0), State.Index)
                                     UpdateQueue(State)
                                 End If
                             End If
@@ -402,12 +410,14 @@ Module modSocket
         ''' freed, so slots above a freed one stay in the table.
         ''' </summary>
         Public Function Remove(ByVal Index2 As Integer) As Long 'Removes an item at the specified index
-            Lst(Index2).State = Nothing
-            Lst(Index2).Login = ""
-            Lst(Index2).Character = ""
-            Lst(Index2).IP = ""
+            SyncLock Me
+                Lst(Index2).State = Nothing
+                Lst(Index2).Login = ""
+                Lst(Index2).Character = ""
+                Lst(Index2).IP = ""
 
-            If Index2 = Index Then Index -= 1
+                If Index2 = Index Then Index -= 1
+            End SyncLock
         End Function
 
         Public Function Item(ByVal Index2 As Integer) As State 'Gets a socket at a certain index

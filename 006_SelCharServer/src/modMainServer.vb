@@ -13,8 +13,7 @@ Module modMainServer
         Log(":SelChar Server started", , LogType.Normal)
         ConnectSQL()
         LoadBannedIPs()
-        Socket.Listen(Config.SelChrPort)
-        AddLog("Socket", "Listening on Port: " & Config.SelChrPort)
+        If Socket.Listen(Config.SelChrPort) Then AddLog("Socket", "Listening on Port: " & Config.SelChrPort) Else AddLog("Socket", "Unable to listen on Port: " & Config.SelChrPort)
     End Sub
 
     Private Sub ConnectSQL()

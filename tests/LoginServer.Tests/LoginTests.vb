@@ -72,6 +72,13 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub StartOnATakenPortSaysItCannotListen()
+        ' The running server holds the port already.
+        StartServer()
+        Assert.Equal("[Socket] Unable to listen on Port: 17000", LogLines(FrmMain.lstLog).FindLast(Function(Line) Line.Contains(" on Port: ")))
+    End Sub
+
+    <Fact>
     Public Sub UserWhoseConnectionIsResetIsUncounted()
         Dim Before As String = FrmMain.lblUserCount.Text
         Using User As New Net.Sockets.TcpClient("127.0.0.1", 17000)
