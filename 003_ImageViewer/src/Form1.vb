@@ -14,7 +14,9 @@ Public Class Form1
         Dim Src As New IO.FileStream(FileName, IO.FileMode.Open, IO.FileAccess.Read)
         Dim ImageBytes() As Byte
         ReDim ImageBytes(Src.Length)
-        Dim Img As New Bitmap(Src)
+        ' A Bitmap read from a stream needs that stream open, so the stored image is a copy that
+        ' outlives Src.
+        Dim Img As New Bitmap(New Bitmap(Src))
         ' The image and both offsets go into the same Index, which keeps the parallel arrays lined
         ' up entry for entry.
         Images.Image(Index) = Img
@@ -97,7 +99,7 @@ Public Class Form1
         Loop
         ' This stream is only for the preview. AddImage opens the file again for the stored copy.
         ImageImport = New IO.FileStream(dlgImport.FileName, IO.FileMode.Open)
-        picMain.Image = New Bitmap(ImageImport)
+        picMain.Image = New Bitmap(New Bitmap(ImageImport))
         ImageImport.Close()
         If chkOverwrite.Checked = True Then
             AddImage(dlgImport.FileName, CurrentIndex, CInt(OX), CInt(OY))
@@ -131,9 +133,8 @@ Public Class Form1
         If CurrentIndex = ImageCount Then
             Response = MsgBox("Insert new image?", MsgBoxStyle.YesNo)
             If Response = MsgBoxResult.No Then
-                ' Stepping back one cancels out the advance below, which leaves the view on the
-                ' last slot. With ImageCount 4 this goes 4 to 3 and back to 4.
-                CurrentIndex -= 1
+                ' The view stays on the last slot, even in a library with no image yet.
+                Exit Sub
             ElseIf Response = MsgBoxResult.Yes Then
                 If dlgImport.ShowDialog() <> DialogResult.OK Then Exit Sub
                 ' Growing ImageCount and all six parallel arrays together keeps the new last slot
@@ -164,7 +165,7 @@ Public Class Form1
                 Dim Input As New IO.FileStream(dlgImport.FileName, IO.FileMode.Open)
                 Dim Buffer(Input.Length) As Byte
                 Input.Read(Buffer, 0, CInt(Input.Length))
-                picMain.Image = New Bitmap(Input)
+                picMain.Image = New Bitmap(New IO.MemoryStream(Buffer))
                 Input.Close()
                 AddImage(dlgImport.FileName, CurrentIndex, CInt(OX), CInt(OY))
                 lblImageNumber.Text = CStr(CurrentIndex) & " of " & CStr(UBound(Images.Image))
@@ -273,6 +274,8 @@ Public Class Form1
         ' A missing index file shows a message and ends the procedure.
         If Not IO.File.Exists(IO.Path.GetDirectoryName(dlgOpen.FileName) & "\" & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix") Then
             MsgBox("Could not find index file " & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix.", MsgBoxStyle.Exclamation, "Error file not found")
+            ' The images are cleared already, so no library is left open for Save to write over.
+            CurrentFile = ""
             Exit Sub
         End If
         Src = New IO.FileStream(IO.Path.GetDirectoryName(dlgOpen.FileName) & "\" & IO.Path.GetFileNameWithoutExtension(dlgOpen.FileName) & ".gix", IO.FileMode.Open)
@@ -294,7 +297,7 @@ Public Class Form1
                 ' would find no data to read.
                 tmpstr.Position = 0
                 On Error Resume Next
-                Dim Img As New Bitmap(tmpstr)
+                Dim Img As New Bitmap(New Bitmap(tmpstr))
                 tmpstr.Close()
                 Images.Image(i) = Img
             End If
@@ -402,11 +405,11 @@ Public Class Form1
                 ' With Overwrite checked, every file in turn replaces the current slot, so only
                 ' the last one imported stays there.
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & ImageName & i & ".bmp", CurrentIndex, 0, 0) : Continue For
-                ' In an empty library (ImageCount 0) the first file goes into the current slot
+                ' In an empty library (no image in slot 0) the first file goes into the current slot
                 ' without growing the arrays. After that, overwrite is True and every further file
                 ' is appended as a new last slot that becomes current. With three files the slots
                 ' used are 0, then 1, then 2.
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -513,7 +516,7 @@ Public Class Form1
                 ' This uses the same slot rule as the range import. The first file fills the
                 ' current slot of an empty library, and every later file is appended and made
                 ' current.
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -537,7 +540,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -561,7 +564,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -585,7 +588,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -610,7 +613,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & (i + 1) & ".png", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -677,7 +680,7 @@ Public Class Form1
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & i & ".bmp", CurrentIndex, OX, OY) : Continue For
                 ' The first file fills the current slot of an empty library. Every later file is
                 ' appended as a new last slot and becomes current.
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -708,7 +711,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & i & ".bmp", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -738,7 +741,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & i & ".bmp", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -768,7 +771,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & i & ".bmp", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)
@@ -798,7 +801,7 @@ Public Class Form1
                 picMain.Image = New Bitmap(ImportImage)
                 ImportImage.Close()
                 If chkOverwrite.Checked = True Then AddImage(dlgImportRange.SelectedPath & "\" & NameHolder & i & ".bmp", CurrentIndex, OX, OY) : Continue For
-                If ImageCount <> 0 Or overwrite = True Then
+                If ImageCount <> 0 Or overwrite = True Or Images.Image(0) IsNot Nothing Then
                     ImageCount += 1
                     CurrentIndex = ImageCount
                     ReDim Preserve Images.ImageFile(ImageCount), Images.Image(ImageCount), Images.FileLength(ImageCount), Images.FileOffset(ImageCount), Images.OffsetX(ImageCount), Images.OffsetY(ImageCount)

@@ -41,7 +41,7 @@ Module modFileFormat
             End If
         Next
         ' ReDim gives C + 1 bytes, so one spare byte follows the last picture; IsRangeInFile and
-        ' MoveArray both rely on index offset + length existing.
+        ' MoveArray both check that index offset + length exists.
         ReDim File(C)
 
         ' consolidate the files
@@ -137,8 +137,8 @@ Module modFileFormat
         If modVariables.File Is Nothing Then Return False
         Dim P As Long = CLng(Position)
         Dim L As Long = CLng(Length)
-        ' Long arithmetic avoids Integer overflow; the bound matches MoveArray reading up to index
-        ' P + L.
+        ' Long arithmetic avoids Integer overflow; the bound matches MoveArray's check that index
+        ' P + L exists.
         Return P >= 0 AndAlso L >= 0 AndAlso P + L <= modVariables.File.Length - 1
     End Function
 
@@ -164,10 +164,10 @@ Module modFileFormat
         If Array Is Nothing OrElse Position < 0 OrElse Length < 0 OrElse CLng(Position) + CLng(Length) > Array.Length - 1 Then
             Throw New ArgumentOutOfRangeException("Length")
         End If
-        ' Copies Length + 1 bytes, Position through Position + Length inclusive; Position 100 and
-        ' Length 50 give 51 bytes.
-        Dim Array2(Length) As Byte
-        For I = Position To Position + Length
+        ' Copies the picture's Length bytes, Position through Position + Length - 1; Position 100
+        ' and Length 50 give 50 bytes.
+        Dim Array2(Length - 1) As Byte
+        For I = Position To Position + Length - 1
             Array2(j) = Array(I)
             j += 1
         Next

@@ -76,6 +76,7 @@ Public Class ViewerTests
         Assert.Equal(1, ImageCount)
         Assert.Equal(New Integer() {3, -5}, Images.OffsetX)
         Assert.Equal(New Integer() {4, 6}, Images.OffsetY)
+        Assert.Equal(Images.FileLength(1), Images.ImageFile(1).File.Length)
         Dim Second As New Bitmap(New MemoryStream(Images.ImageFile(1).File))
         Assert.Equal(New Size(7, 9), Second.Size)
         Assert.Equal(Color.Blue.ToArgb(), Second.GetPixel(0, 0).ToArgb())
@@ -91,6 +92,13 @@ Public Class ViewerTests
         Click(Viewer, "btnPrevious_Click")
         Assert.Equal(0, CurrentIndex)
         Assert.Equal("20 x 30", Viewer.lblDimen.Text)
+        ' Next on the last slot inserts a new picture there.
+        Click(Viewer, "btnNext_Click")
+        Viewer.dlgImport.FileName = MakePicture("c.png", 5, 6, Color.Green)
+        ClickAnswering(Viewer, "btnNext_Click", "", "", "2", "3")
+        Assert.Equal(2, ImageCount)
+        Assert.Equal(New Size(5, 6), Images.Image(2).Size)
+        Assert.Equal("5 x 6", Viewer.lblDimen.Text)
     End Sub
 
     <Fact>
@@ -126,8 +134,13 @@ Public Class ViewerTests
         ClickAnswering(Viewer, "mnuNew_Click", "", "fresh")
         Assert.Equal(0, ImageCount)
         Assert.Equal("0 of 0", Viewer.lblImageNumber.Text)
+        ' Declining to insert leaves the empty library as it was.
+        ClickAnswering(Viewer, "btnNext_Click")
+        Assert.Equal(0, CurrentIndex)
         Viewer.dlgOpen.FileName = Path.Combine(Folder, "fresh.gil")
         ClickAnswering(Viewer, "mnuOpen_Click", "", "")
+        ' Nothing is left open, so Save writes no index.
+        ClickAnswering(Viewer, "mnuSave_Click", "")
         Assert.False(IO.File.Exists(Path.Combine(Folder, "fresh.gix")))
     End Sub
 
