@@ -85,10 +85,10 @@ Module Engine
                 FogColour = Color.FromArgb(1, 100, 0, 0)
                 D3D.Clear(Direct3D.ClearFlags.Target, FogColour, 0, 0)
             End If
+            D3D.BeginScene()
             GameSprite.Begin(Direct3D.SpriteFlags.AlphaBlend)
             DrawFog()
             GameSprite.End()
-            D3D.BeginScene()
             D3D.EndScene()
             D3D.SetRenderTarget(0, GameSurface)
             D3D.Clear(Direct3D.ClearFlags.Target, Color.FromArgb(0, 0, 0), 0, 0)
