@@ -101,11 +101,8 @@ Module modSocket
             Dim LIP As String
             LIP = GetTok(client.RemoteEndPoint.ToString, 0, ":")
             ' Add assigns tState.Index, the key every later lookup uses, and stores the address
-            ' text used by the ban check and the disconnect event. The table is changed by one
-            ' thread at a time, as in Disconnect.
-            SyncLock SocketList
-                tState = SocketList.Add(tState, LIP)
-            End SyncLock
+            ' text used by the ban check and the disconnect event.
+            tState = SocketList.Add(tState, LIP)
             ReDim tState.Buffer(tState.BufferSize)
 
             'continue to listen:
@@ -249,20 +246,23 @@ Module modSocket
         ''' </summary>
         Public Function Add(ByVal tState As State, ByVal IP As String) As State
             Dim I As Integer
-            For I = 0 To 32766
-                If Not Lst.Contains(I) Then
-                    If Lst.Item(I) Is Nothing Then
-                        tState.Index = I
-                        Dim tmpLst As ListType
-                        tmpLst.State = tState
-                        tmpLst.Login = ""
-                        tmpLst.Character = ""
-                        tmpLst.IP = IP
-                        Lst.Add(tState.Index, tmpLst)
-                        Return tState
+            ' The table is changed by one thread at a time, as in Disconnect.
+            SyncLock Me
+                For I = 0 To 32766
+                    If Not Lst.Contains(I) Then
+                        If Lst.Item(I) Is Nothing Then
+                            tState.Index = I
+                            Dim tmpLst As ListType
+                            tmpLst.State = tState
+                            tmpLst.Login = ""
+                            tmpLst.Character = ""
+                            tmpLst.IP = IP
+                            Lst.Add(tState.Index, tmpLst)
+                            Return tState
+                        End If
                     End If
-                End If
-            Next I
+                Next I
+            End SyncLock
 
         End Function
 

@@ -149,11 +149,8 @@ Module modSocket
                 ReceiveSock = ListenSock.EndAccept(ar)
                 State.WSocket = ReceiveSock
                 ' Lst.Add returns -1 when all 32768 slots are taken. Otherwise it returns the slot
-                ' number, which becomes the Ind used by SendData and EndConn. Both listeners'
-                ' accepts and the disconnects change the table, one at a time.
-                SyncLock Lst
-                    State.Index = Lst.Add(State, GetTok(ReceiveSock.RemoteEndPoint.ToString, 0, ":"))
-                End SyncLock
+                ' number, which becomes the Ind used by SendData and EndConn.
+                State.Index = Lst.Add(State, GetTok(ReceiveSock.RemoteEndPoint.ToString, 0, ":"))
 
                 If State.Index = -1 Then
                     'No free slot in the session table
@@ -363,27 +360,9 @@ Module modSocket
         Public Function Add(ByVal value As State, Optional ByVal ip As String = "") As Long 'Main function that creates a list item
             Dim L As Integer
 
-            If Index = -1 Then  'First to be added
-                Index += 1
-                Lst(Index).State = value
-                Lst(Index).Login = ""
-                Lst(Index).Character = ""
-                Lst(Index).IP = ip
-                Add = Index
-            Else
-                Dim FreeIndex As Integer = -1
-
-                ' Reuses the lowest free slot before growing the table.
-                For L = 0 To Index
-                    If Lst(L).State Is Nothing Then
-                        FreeIndex = L
-                        Exit For
-                    End If
-                Next
-
-                If FreeIndex = -1 Then
-                    ' Index is already at 32767, so -1 tells Accept to close the socket.
-                    If Index >= Lst.Length - 1 Then Return -1
+            ' Both listeners' accepts and the disconnects change the table, one at a time.
+            SyncLock Me
+                If Index = -1 Then  'First to be added
                     Index += 1
                     Lst(Index).State = value
                     Lst(Index).Login = ""
@@ -391,13 +370,34 @@ Module modSocket
                     Lst(Index).IP = ip
                     Add = Index
                 Else
-                    Lst(FreeIndex).State = value
-                    Lst(FreeIndex).Login = ""
-                    Lst(FreeIndex).Character = ""
-                    Lst(FreeIndex).IP = ip
-                    Add = FreeIndex
+                    Dim FreeIndex As Integer = -1
+
+                    ' Reuses the lowest free slot before growing the table.
+                    For L = 0 To Index
+                        If Lst(L).State Is Nothing Then
+                            FreeIndex = L
+                            Exit For
+                        End If
+                    Next
+
+                    If FreeIndex = -1 Then
+                        ' Index is already at 32767, so -1 tells Accept to close the socket.
+                        If Index >= Lst.Length - 1 Then Return -1
+                        Index += 1
+                        Lst(Index).State = value
+                        Lst(Index).Login = ""
+                        Lst(Index).Character = ""
+                        Lst(Index).IP = ip
+                        Add = Index
+                    Else
+                        Lst(FreeIndex).State = value
+                        Lst(FreeIndex).Login = ""
+                        Lst(FreeIndex).Character = ""
+                        Lst(FreeIndex).IP = ip
+                        Add = FreeIndex
+                    End If
                 End If
-            End If
+            End SyncLock
 
         End Function
 
