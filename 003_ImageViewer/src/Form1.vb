@@ -113,10 +113,12 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Saves a copy of the image in the current slot to the chosen file.
+    ''' Saves a copy of the image in the current slot to the chosen file. Nothing happens if the slot
+    ''' is empty.
     ''' </summary>
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         If CurrentFile = "" Then MsgBox("There is no current image library open.", MsgBoxStyle.Exclamation) : Exit Sub
+        If Images.Image(CurrentIndex) Is Nothing Then Exit Sub
         If dlgExport.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim OutImage As New Bitmap(Images.Image(CurrentIndex))
         OutImage.Save(dlgExport.FileName)
@@ -317,13 +319,16 @@ Public Class Form1
 
     ''' <summary>
     ''' Jumps to an index the user types. Input that is not numeric leaves the index unchanged. For
-    ''' an empty slot a message is shown and the picture stays as it was.
+    ''' an empty slot, or one past either end, a message is shown and the index and picture stay as
+    ''' they were.
     ''' </summary>
     Private Sub btnJump_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnJump.Click
         If CurrentFile = "" Then Exit Sub
         Dim ImageNum As String = InputBox("Please enter the image index you want to jump to.")
-        If IsNumeric(ImageNum) Then CurrentIndex = CInt(ImageNum)
-        If Not Images.Image(CurrentIndex) Is Nothing Then
+        Dim JumpTo As Integer = CurrentIndex
+        If IsNumeric(ImageNum) Then JumpTo = CInt(ImageNum)
+        If JumpTo >= 0 AndAlso JumpTo <= UBound(Images.Image) AndAlso Not Images.Image(JumpTo) Is Nothing Then
+            CurrentIndex = JumpTo
             picMain.Image = Images.Image(CurrentIndex)
             lblImageNumber.Text = CStr(CurrentIndex) & " of " & CStr(UBound(Images.Image))
         Else
@@ -346,7 +351,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Exports slots StartNum to LastNum as bitmaps named by their index, such as 12.bmp for slot
-    ''' 12. The export stops at the first empty slot in the range.
+    ''' 12. The export stops at the first empty slot in the range, or at the first index with no slot.
     ''' </summary>
     Private Sub mnuExportRange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExportRange.Click
         If CurrentFile = "" Then MsgBox("There is no current image library open.", MsgBoxStyle.Exclamation) : Exit Sub
@@ -359,7 +364,7 @@ Public Class Form1
         If IsNumeric(IndexNum) = True Then LastNum = CInt(IndexNum) Else Exit Sub
         For i As Integer = StartNum To LastNum
             If dlgExportRange.SelectedPath <> "" Then
-                If Images.Image(i) Is Nothing Then Exit Sub
+                If i < 0 OrElse i > UBound(Images.Image) OrElse Images.Image(i) Is Nothing Then Exit Sub
                 Dim TmpImage As New Bitmap(Images.Image(i))
                 TmpImage.Save(IO.Path.Combine(dlgExportRange.SelectedPath, CStr(i) & ".bmp"))
             End If
@@ -420,7 +425,7 @@ Public Class Form1
         Next
         picMain.Image = Images.Image(CurrentIndex)
         lblImageNumber.Text = CStr(CurrentIndex) & " of " & CStr(UBound(Images.Image))
-        lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
+        If Not picMain.Image Is Nothing Then lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
         lblOffsetX.Text = "Offset X: " & Images.OffsetX(CurrentIndex)
         lblOffsetY.Text = "Offset Y: " & Images.OffsetY(CurrentIndex)
         MsgBox("Import Complete.", MsgBoxStyle.Information)
@@ -455,7 +460,7 @@ Public Class Form1
         Loop
         Images.OffsetX(CurrentIndex) = CInt(OX)
         Images.OffsetY(CurrentIndex) = CInt(OY)
-        lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
+        If Not picMain.Image Is Nothing Then lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
         lblOffsetX.Text = "Offset X: " & Images.OffsetX(CurrentIndex)
         lblOffsetY.Text = "Offset Y: " & Images.OffsetY(CurrentIndex)
     End Sub
@@ -625,7 +630,7 @@ Public Class Form1
         ' The view shows the last slot written.
         picMain.Image = Images.Image(CurrentIndex)
         lblImageNumber.Text = CStr(CurrentIndex) & " of " & CStr(UBound(Images.Image))
-        lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
+        If Not picMain.Image Is Nothing Then lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
         lblOffsetX.Text = "Offset X: " & Images.OffsetX(CurrentIndex)
         lblOffsetY.Text = "Offset Y: " & Images.OffsetY(CurrentIndex)
 
@@ -812,7 +817,7 @@ Public Class Form1
         Next
         picMain.Image = Images.Image(CurrentIndex)
         lblImageNumber.Text = CStr(CurrentIndex) & " of " & CStr(UBound(Images.Image))
-        lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
+        If Not picMain.Image Is Nothing Then lblDimen.Text = CStr(picMain.Image.Size.Width) & " x " & CStr(picMain.Image.Size.Height)
         lblOffsetX.Text = "Offset X: " & Images.OffsetX(CurrentIndex)
         lblOffsetY.Text = "Offset Y: " & Images.OffsetY(CurrentIndex)
 

@@ -92,6 +92,9 @@ Public Class ViewerTests
         Click(Viewer, "btnPrevious_Click")
         Assert.Equal(0, CurrentIndex)
         Assert.Equal("20 x 30", Viewer.lblDimen.Text)
+        ' A jump past the last slot is answered with a message and stays where it was.
+        ClickAnswering(Viewer, "btnJump_Click", "5", "")
+        Assert.Equal(0, CurrentIndex)
         ' Next on the last slot inserts a new picture there.
         Click(Viewer, "btnNext_Click")
         Viewer.dlgImport.FileName = MakePicture("c.png", 5, 6, Color.Green)
@@ -107,7 +110,8 @@ Public Class ViewerTests
         Dim Target As String = Path.Combine(Folder, "xr")
         Directory.CreateDirectory(Target)
         Viewer.dlgExportRange.SelectedPath = Target
-        ClickAnswering(Viewer, "mnuExportRange_Click", "", "0", "1", "")
+        ' The range may run past the last slot.
+        ClickAnswering(Viewer, "mnuExportRange_Click", "", "0", "3")
         Assert.Equal({"0.bmp", "1.bmp"}, Directory.GetFiles(Target).Select(Function(Name) Path.GetFileName(Name)).OrderBy(Function(Name) Name))
         Assert.Equal(New Size(7, 9), New Bitmap(Path.Combine(Target, "1.bmp")).Size)
     End Sub
@@ -134,6 +138,16 @@ Public Class ViewerTests
         ClickAnswering(Viewer, "mnuNew_Click", "", "fresh")
         Assert.Equal(0, ImageCount)
         Assert.Equal("0 of 0", Viewer.lblImageNumber.Text)
+        ' Its empty slot exports nothing, takes offsets, and a range import that finds no file
+        ' leaves it empty.
+        Viewer.dlgExport.FileName = Path.Combine(Folder, "none.bmp")
+        ClickAnswering(Viewer, "btnExport_Click", "")
+        Assert.False(IO.File.Exists(Path.Combine(Folder, "none.bmp")))
+        ClickAnswering(Viewer, "mnuOffsets_Click", "1", "2")
+        Assert.Equal("Offset X: 1", Viewer.lblOffsetX.Text)
+        Viewer.dlgImportRange.SelectedPath = Folder
+        ClickAnswering(Viewer, "mnuImportRange_Click", "", "", "tile", "0", "2", "", "")
+        Assert.Equal(0, ImageCount)
         ' Declining to insert leaves the empty library as it was.
         ClickAnswering(Viewer, "btnNext_Click")
         Assert.Equal(0, CurrentIndex)
