@@ -91,8 +91,9 @@ Module modSocket
             Dim State As State
             Try
                 Dim MyData() As Byte = Encoding.ASCII.GetBytes(Data)
-                'Checks packet size
-                If MyData.Length - 1 > MaxPacketSize Then MsgBox("Error")
+                'Checks packet size: a longer packet is reported and still sent, as the client joins
+                'what it reads until the packet's end mark.
+                If MyData.Length - 1 > MaxPacketSize Then RaiseEvent onError("Packet of " & MyData.Length & " bytes is larger than MaxPacketSize", State)
 
                 'Sets socket to send data to it
                 State = Lst.Item(Ind)
@@ -116,8 +117,9 @@ Module modSocket
             Dim State As State
             Try
                 Dim MyData() As Byte = Encoding.ASCII.GetBytes(Data)
-                'Checks packet size
-                If MyData.Length - 1 > MaxPacketSize Then MsgBox("Error")
+                'Checks packet size: a longer packet is reported and still sent, as the client joins
+                'what it reads until the packet's end mark.
+                If MyData.Length - 1 > MaxPacketSize Then RaiseEvent onError("Packet of " & MyData.Length & " bytes is larger than MaxPacketSize", State)
 
                 'Send data out now
                 State = Lst.Item(Ind)

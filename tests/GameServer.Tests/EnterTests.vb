@@ -79,6 +79,21 @@ Public Class EnterGameTests
     End Sub
 
     <Fact>
+    Public Sub ANoticeLongerThanAPacketArrivesWhole()
+        MakeCharacter("enter5", "Walker5")
+        Dim Shipped As String = Notice
+        Notice = New String("n"c, 9000)
+        Try
+            Using User As New Client(17200)
+                User.Send(127, "enter5/Walker5/777/20051201/pw")
+                Assert.Equal(Notice, User.Expect(125).Body)
+            End Using
+        Finally
+            Notice = Shipped
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LeavingSavesTheCharacterAndItsItemsForTheNextLogin()
         MakeCharacter("enter4", "Walker4", 1)
         Dim X, Y As Integer
