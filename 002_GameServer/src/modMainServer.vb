@@ -1310,22 +1310,38 @@ Module modMainServer
             SavePlayerData = False
         End Try
     End Function
+    ''' <summary>
+    ''' Replaces the player's saved items in one transaction: when the delete, an insert or the
+    ''' commit fails, it is rolled back, so the items saved before stay.
+    ''' </summary>
     Public Sub SavePlayerItems(ByVal Player As clsPlayer)
-        RemovePlayerItems(Player.Name)
+        RunStatement("BEGIN TRANSACTION")
+        Dim Saved As Boolean = RemovePlayerItems(Player.Name)
         For X As Integer = 0 To 13
             If Not Player.Equipment(X) Is Nothing Then
-                SaveItem(Player.Name, Player.Equipment(X))
+                Saved = Saved AndAlso SaveItem(Player.Name, Player.Equipment(X))
             End If
         Next X
 
         For X As Integer = 0 To 55
             If Not Player.BagItems(X) Is Nothing Then
-                SaveItem(Player.Name, Player.BagItems(X))
+                Saved = Saved AndAlso SaveItem(Player.Name, Player.BagItems(X))
             End If
         Next X
+        If Not (Saved AndAlso RunStatement("COMMIT TRANSACTION")) Then RunStatement("ROLLBACK TRANSACTION")
     End Sub
 
-    Private Sub SaveItem(ByVal PlayerName As String, ByVal Item As clsPlayerItem)
+    Private Function RunStatement(ByVal Statement As String) As Boolean
+        Try
+            Dim SqlAccCmd As New SqlCommand(Statement, SqlConnAcc)
+            SqlAccCmd.ExecuteNonQuery()
+            SqlAccCmd.Dispose()
+            RunStatement = True
+        Catch ex As Exception
+        End Try
+    End Function
+
+    Private Function SaveItem(ByVal PlayerName As String, ByVal Item As clsPlayerItem) As Boolean
         Try
             Dim SqlAccCmd As SqlCommand
             Dim buffer As String
@@ -1369,13 +1385,14 @@ Module modMainServer
             SqlAccCmd.ExecuteNonQuery()
             SqlAccCmd.Dispose()
             SqlAccCmd = Nothing
+            SaveItem = True
 
         Catch ex As Exception
             MessageBox.Show("Writing item info failed for char: " & PlayerName & vbNewLine & ex.Message)
         End Try
-    End Sub
+    End Function
 
-    Private Sub RemovePlayerItems(ByVal PlayerName As String)
+    Private Function RemovePlayerItems(ByVal PlayerName As String) As Boolean
         Try
             Dim SqlAccCmd As SqlCommand
             Dim buffer As String
@@ -1386,10 +1403,11 @@ Module modMainServer
             SqlAccCmd.ExecuteNonQuery()
             SqlAccCmd.Dispose()
             SqlAccCmd = Nothing
+            RemovePlayerItems = True
 
         Catch ex As Exception
             MessageBox.Show("Deleting item info failed for char:" & PlayerName & vbNewLine & ex.Message)
         End Try
-    End Sub
+    End Function
 
 End Module
